@@ -153,7 +153,7 @@ Partial Public Class Campi
                 ' date.
                 If Not Trim(psValore) = "" Then
                     ldData = CDate(psValore)
-                    moTxtCampoGiorno(miIndiceCampo).Text = Day(ldData)
+                    moTxtCampoGiorno(miIndiceCampo).Text = DateAndTime.Day(ldData)
                     mbTextBoxChanged = False
                     ' The month box shows a translated month name, with accents stripped only when
                     ' the language is "IT". The month number is kept in the month box's Tag below.

@@ -7,8 +7,6 @@ Partial Public Class Campi
     Dim mbCrtlPremuto1 As Boolean
     Dim mbFlagRiservato As Boolean
 
-    'Rende disponibile la possibiltà di ricercare un carattere speciale, quando si utilizza la funzione CtrlLeft e CtrlRight
-    Const msCaratteri As String = "@, §, #, *, &, ^, -, _, ©, ®, """", ‘, ’, •, ç, Š, Ž, —, ß, \, |, ~, ., ,, :, ;, !, ?, …, ¿, ¡, €, £, $, ¢, (, ), [, ], {, }, =, >, <, +, -, *, /, ^, %, ‰, ±, ¼, ½, ¾, ², ³,  "
 
     ''' <summary>
     ''' msTipoValoriDiRitorno is indexed by the position in moTxtCampoMese, so the two arrays must

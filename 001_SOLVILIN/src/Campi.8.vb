@@ -1,5 +1,5 @@
 Partial Public Class Campi
-    Inherits Form
+    Inherits System.Windows.Forms.Form
 
     Public SOLVILIN As New SOLVILIN
     Private TGStringhe As New Stringhe
@@ -11,7 +11,21 @@ Partial Public Class Campi
         Data = 3
         Menu = 4
         Password = 5
+        Numerico = 1
+        assente = 2
     End Enum
+
+    ' Each value equals the Tipo code of the rows whose input it filters.
+    Public Enum enumTipoValoriCampo
+        Numerico = 3
+        EtaCampi = 2
+        Decimale = 1
+    End Enum
+
+    Private mfAltezzaTextBox As Single
+    Private mfPosizioneSinistra As Single
+    Private mfLunghezzaTextBox As Single
+    Private mbPrimoCampoAggiunto As Boolean
 
     Private Sub TextBoxMeseGotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
         Me.Refresh()

@@ -141,12 +141,5 @@ Partial Public Class Campi
     Private Const MI_MAX_ALTEZZA_FORM As Integer = 500
     Private Const MBT_MARGINE_SINISTRO_LABEL As Byte = 12
     'ciclo300 27/06/2018
-    Private Const msCaratteri As String = "@, §, #, *, &, ^, -, _, ©, ®, """", " & _
-    ChrW(8216) & ", " & ChrW(8217) & ", " & ChrW(8226) & ", ç, Š, Ž, —, ß, \, |, ~, ., ,, :, ;, !, ?, …, ¿, ¡, €, £, $, ¢, (, ), [, ], {, }, =, >, <, +, -, *, /, ^, %, ‰, ±, ¼, ½, ¾, ², ³, " & ChrW(9)
 
-    ''' <summary>
-    ''' Reads the key's state at the moment of the call, not from the message queue. A negative
-    ''' result means the high-order bit is set, so the key is down.
-    ''' </summary>
-    Private Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Keys) As Short
 End Class

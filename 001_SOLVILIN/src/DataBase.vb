@@ -1,15 +1,7 @@
-Imports System.Data.OleDb
+Imports OleDb
 Module Module1
-    ''' <summary>
-    ''' Rectangle stands in for RECT. The four Int32 fields share the same order, so X, Y, Width and
-    ''' Height hold left, top, right and bottom.
-    ''' </summary>
-    Public Declare Function ClipCursor Lib "user32" (ByRef lpRect As Rectangle) As Integer
 
-    Public Declare Function GetWindowRect Lib "user32" (ByVal hwnd As Integer, ByRef lpRect As Rectangle) As Integer
-    Public Declare Function GetDesktopWindow Lib "user32" () As Integer
-
-    Public Sub BloccaPuntatore(poForm As Form)
+    Public Sub BloccaPuntatore(poForm As System.Windows.Forms.Form)
         Dim lResult As Long
         Dim lwRect As Rectangle
 
@@ -19,7 +11,7 @@ Module Module1
     ''' <summary>
     ''' Unclips the pointer by clipping it to the whole desktop rectangle.
     ''' </summary>
-    Public Sub SbloccaPuntatore(poForm As Form)
+    Public Sub SbloccaPuntatore(poForm As System.Windows.Forms.Form)
         Dim lResult As Long
         Dim lwRect As Rectangle
         Dim hWnd As Long

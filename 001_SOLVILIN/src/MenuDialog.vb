@@ -38,9 +38,6 @@ Public Class MenuDialog
 
 	Private msDescrizione As String
 
-	Public Declare Function SendMessage Lib "user32" _
-	  Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Int32,
-	  ByVal wParam As Int32, ByVal lParam As Int32) As Int32
 	Private Const EM_GETLINECOUNT As Int32 = &HBA
 
 	''' <summary>

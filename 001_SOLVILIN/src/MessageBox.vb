@@ -5,7 +5,6 @@ Imports System.Runtime.InteropServices
 ''' as the selection moves.
 ''' </summary>
 Public Class MessageBox
-    Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
     Private Const EM_GETLINECOUNT As Integer = &HBA
 

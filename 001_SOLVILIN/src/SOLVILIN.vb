@@ -140,12 +140,20 @@ Public Class SOLVILIN
 
             loDataBase.Command(lsTemp)
 
-            ' Only the two flags are assigned after inserting defaults. The other screen fields of
-            ' this instance keep 0 or Nothing, although the row just written holds 200, 40, 'nero'
-            ' and so on.
+            ' This instance takes the defaults just written.
             Me.TGIngranditoreDisattivato = False
 
             Me.TGATuttoSchermo = False
+            Me.TGHeightIngranditore = 200
+            Me.TGDimensioneCaratteriIngranditore = 40
+            Me.TGColoreDelleLettereIngranditore = "nero"
+            Me.TGColoreDelloSfondoIngranditore = "grigiochiaro"
+            Me.TGColoreDelCursoreIngranditore = "rossoacceso"
+            Me.TGDimensioneCaratteriOrdinari = 16
+            Me.TGColoreDelleLettereOrdinari = "nero"
+            Me.TGColoreDelloSfondoOrdinari = "bianco"
+            Me.TGColoreDelloSfondo = "verdechiaro"
+            Me.TGPosizioneIngranditore = 2
 
         End If
 

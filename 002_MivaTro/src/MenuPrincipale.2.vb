@@ -117,7 +117,7 @@ Partial Public Class MenuPrincipale
                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
                         loValoriMessaggio = loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf AndrewSilenzioGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -136,7 +136,7 @@ Identificativo:
                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
                         loValoriMessaggio = loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf MessaggioGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -148,8 +148,8 @@ Identificativo:
                             Case MessageBox.Valori.Yes
 
                                 loCampi = New Campi
-                                loCampi.Aggiungi(TGStringhe.Traduzioni("identificativo") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "identificativo", TGStringhe.Traduzioni("identificativochetiestatoassegnato"), "", True, Nothing)
-                                loCampi.Aggiungi(TGStringhe.Traduzioni("password") & ":", Campi.Tipo.PasswordCriptata, 50, "password", TGStringhe.Traduzioni("passwordchehaisceltoprecedentemente"), "", True, Nothing)
+                                loCampi.Aggiungi(TGStringhe.Traduzioni("identificativo") & ":", Campi.Tipo.Testo, 30, "identificativo", TGStringhe.Traduzioni("identificativochetiestatoassegnato"), "", True, Nothing)
+                                loCampi.Aggiungi(TGStringhe.Traduzioni("password") & ":", Campi.Tipo.Password, 50, "password", TGStringhe.Traduzioni("passwordchehaisceltoprecedentemente"), "", True, Nothing)
                                 loCampi.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                                 loCampi.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -163,7 +163,7 @@ Identificativo:
                                 ingranditore = loCampi.SOLVILIN.TGSintesiVocale.ing
                                 laValori = loCampi.Chiama(TGStringhe.Traduzioni("immettiituoidati"))
                                 mbNoKeyUp = True
-                                AddHandler ingranditore.GotFocus, AddressOf CampoLogonGotFocus
+                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                 moPictureBoxIngranditore.Controls.Remove(loCampi.SOLVILIN.TGSintesiVocale.ing)
                                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -188,9 +188,9 @@ Identificativo:
                                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                         mbNoKeyUp = True
-                                        AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -380,9 +380,9 @@ Identificativo:
                                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                         mbNoKeyUp = True
-                                        AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -413,9 +413,9 @@ Verifica:
                                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                         mbNoKeyUp = True
-                                        AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -462,23 +462,23 @@ Verifica:
                                     End If
                                     loLista = New System.Windows.Forms.ListBox
                                     loLista.Items.Add(TGStringhe.Traduzioni("persona") & "|" & TGStringhe.Traduzioni("personafisicacheusailprogramma"))
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("tipodiutente") & ":", Campi.Tipo.ListaScorrimento, 0, "tipodiutente", "", lsTipoUtenteScheda, False, loLista)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cognome") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 50, "cognome", TGStringhe.Traduzioni("scriviiltuocognome"), lsCognomeScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("nome") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "nome", TGStringhe.Traduzioni("scriviiltuonome"), lsNomeScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("codicefiscale") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 16, "codicefiscale", TGStringhe.Traduzioni("scriviiltuocodicefiscale"), lsCodiceFiscaleScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("tipodiutente") & ":", Campi.Tipo.Menu, 0, "tipodiutente", "", lsTipoUtenteScheda, False, loLista)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cognome") & ":", Campi.Tipo.Testo, 50, "cognome", TGStringhe.Traduzioni("scriviiltuocognome"), lsCognomeScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("nome") & ":", Campi.Tipo.Testo, 30, "nome", TGStringhe.Traduzioni("scriviiltuonome"), lsNomeScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("codicefiscale") & ":", Campi.Tipo.Testo, 16, "codicefiscale", TGStringhe.Traduzioni("scriviiltuocodicefiscale"), lsCodiceFiscaleScheda, True, Nothing)
                                     loCampi.Aggiungi(TGStringhe.Traduzioni("datadinascita") & ":", Campi.Tipo.Data, 0, "datadinascita", TGStringhe.Traduzioni("latuadatadinascita"), Replace(lsDataNascitaScheda, "|", "/"), True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("luogodinascita") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 50, "luogodinascita", TGStringhe.Traduzioni("localitaincuiseinato"), lsLuogoNascitaScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("nazione") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "nazione", TGStringhe.Traduzioni("nazioneincuivivi"), lsNazioneScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("comune") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "comune", TGStringhe.Traduzioni("comuneincuivivi"), lsComuneScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("provincia") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "provincia", TGStringhe.Traduzioni("provinciaincuivivi"), lsProvinciaScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cap") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 5, "cap", TGStringhe.Traduzioni("codicediavviamento"), lsCapScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("indirizzo") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 100, "indirizzo", TGStringhe.Traduzioni("viaenumerocivico"), lsIndirizzoScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("email") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 50, "email", TGStringhe.Traduzioni("iltuoindirizzodiposta"), lsEmailScheda, False, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("contattoskype") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 50, "contattoskype", TGStringhe.Traduzioni("identificativoskype"), lsSkypeScheda, False, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("telefono") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "telefono", TGStringhe.Traduzioni("untuonomeroditelefono"), lsTelefono1Scheda, False, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cellulare") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "cellulare", TGStringhe.Traduzioni("untuonomerodicellulare"), lsTelefono2Scheda, False, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("identificativo") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 30, "identificativo", TGStringhe.Traduzioni("scegliunnomeutente"), lsUsernameScheda, True, Nothing)
-                                    loCampi.Aggiungi(TGStringhe.Traduzioni("password") & ":", Campi.Tipo.PasswordCriptata, 50, "password", TGStringhe.Traduzioni("scegliunapassword"), "", True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("luogodinascita") & ":", Campi.Tipo.Testo, 50, "luogodinascita", TGStringhe.Traduzioni("localitaincuiseinato"), lsLuogoNascitaScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("nazione") & ":", Campi.Tipo.Testo, 30, "nazione", TGStringhe.Traduzioni("nazioneincuivivi"), lsNazioneScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("comune") & ":", Campi.Tipo.Testo, 30, "comune", TGStringhe.Traduzioni("comuneincuivivi"), lsComuneScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("provincia") & ":", Campi.Tipo.Testo, 30, "provincia", TGStringhe.Traduzioni("provinciaincuivivi"), lsProvinciaScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cap") & ":", Campi.Tipo.Testo, 5, "cap", TGStringhe.Traduzioni("codicediavviamento"), lsCapScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("indirizzo") & ":", Campi.Tipo.Testo, 100, "indirizzo", TGStringhe.Traduzioni("viaenumerocivico"), lsIndirizzoScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("email") & ":", Campi.Tipo.Testo, 50, "email", TGStringhe.Traduzioni("iltuoindirizzodiposta"), lsEmailScheda, False, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("contattoskype") & ":", Campi.Tipo.Testo, 50, "contattoskype", TGStringhe.Traduzioni("identificativoskype"), lsSkypeScheda, False, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("telefono") & ":", Campi.Tipo.Testo, 30, "telefono", TGStringhe.Traduzioni("untuonomeroditelefono"), lsTelefono1Scheda, False, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("cellulare") & ":", Campi.Tipo.Testo, 30, "cellulare", TGStringhe.Traduzioni("untuonomerodicellulare"), lsTelefono2Scheda, False, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("identificativo") & ":", Campi.Tipo.Testo, 30, "identificativo", TGStringhe.Traduzioni("scegliunnomeutente"), lsUsernameScheda, True, Nothing)
+                                    loCampi.Aggiungi(TGStringhe.Traduzioni("password") & ":", Campi.Tipo.Password, 50, "password", TGStringhe.Traduzioni("scegliunapassword"), "", True, Nothing)
                                     loCampi.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                                     moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                                     loCampi.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -493,7 +493,7 @@ Verifica:
 
                                     laValoriScheda = loCampi.Chiama(TGStringhe.Traduzioni("creaunanuovascheda"))
                                     mbNoKeyUp = True
-                                    AddHandler ingranditore.GotFocus, AddressOf CampoLogonGotFocus
+                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                     moPictureBoxIngranditore.Controls.Remove(loCampi.SOLVILIN.TGSintesiVocale.ing)
                                     moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -547,9 +547,9 @@ Verifica:
                                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                         mbNoKeyUp = True
-                                        AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -570,9 +570,9 @@ Verifica:
                                                 loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                                 moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                 ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                                 mbNoKeyUp = True
-                                                AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                                 moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                 moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -601,9 +601,9 @@ Verifica:
                                             loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                             moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                             ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                            loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                            loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                             mbNoKeyUp = True
-                                            AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                            AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                             AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                             moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                             moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -623,9 +623,9 @@ Verifica:
                                                 loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                                 moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                 ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                                 mbNoKeyUp = True
-                                                AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                                 moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                 moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -634,7 +634,7 @@ Verifica:
                                             Else
 
                                                 loCampi = New Campi
-                                                loCampi.Aggiungi(TGStringhe.Traduzioni("riscrivilaparolachiave") & ":", Campi.Tipo.PasswordCriptata, 50, "password", TGStringhe.Traduzioni("deviscriverenuovamentelastessapassword"), "", True, Nothing)
+                                                loCampi.Aggiungi(TGStringhe.Traduzioni("riscrivilaparolachiave") & ":", Campi.Tipo.Password, 50, "password", TGStringhe.Traduzioni("deviscriverenuovamentelastessapassword"), "", True, Nothing)
                                                 loCampi.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                                                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                                                 loCampi.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -648,7 +648,7 @@ Verifica:
                                                 ingranditore = loCampi.SOLVILIN.TGSintesiVocale.ing
                                                 laValoriScheda = loCampi.Chiama("")
                                                 mbNoKeyUp = True
-                                                AddHandler ingranditore.GotFocus, AddressOf CampoLogonGotFocus
+                                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                                 moPictureBoxIngranditore.Controls.Remove(loCampi.SOLVILIN.TGSintesiVocale.ing)
                                                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -667,9 +667,9 @@ Verifica:
                                                     loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                                     moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                     ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                                     mbNoKeyUp = True
-                                                    AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                                     moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -733,9 +733,9 @@ Verifica:
                                     loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                     moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                     ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                     mbNoKeyUp = True
-                                    AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                     moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -775,9 +775,9 @@ Verifica:
                                     loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                     moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                     ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                                    loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                                     mbNoKeyUp = True
-                                    AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                                     moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -805,9 +805,9 @@ MostraEsito:
                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -909,7 +909,7 @@ CaricaMenu:
                     moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                     moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                     ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                    AddHandler ingranditore.GotFocus, AddressOf MenuGotFocus
+                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                     If psIdMenu = "youtube" And moForm(miIndiceFormCorrente).TGVociMenu(0).ToString <> "ricerca" Then
                         moForm(miIndiceFormCorrente).ChiamaMenu(psIdMenu, False, 1)
@@ -974,7 +974,7 @@ CaricaMenu:
                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                AddHandler ingranditore.GotFocus, AddressOf MenuGotFocus
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                 moForm(miIndiceFormCorrente).ChiamaMenu(psIdMenu, False, 0)
                 mbDuplica = True
@@ -999,9 +999,9 @@ CaricaMenu:
                 loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                 moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                 mbNoKeyUp = True
-                AddHandler ingranditore.GotFocus, AddressOf EditorGotFocus
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                 moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                 moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1027,9 +1027,9 @@ CaricaMenu:
                     moForm(miIndiceFormCorrente).AggiungiVoceMenu(lnI, psIdMenu & "|" & lnI, "", Nothing, False)
                 Next
                 If psIdMenu = "volume" Then
-                    AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf VolumeSelectedIndexChanged
+                    AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedVolume
                 Else
-                    AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf VelocitaSelectedIndexChanged
+                    AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedVelocita
                 End If
                 ResizeOggetti()
                 moForm(miIndiceFormCorrente).ChiamaMenu(psIdMenu, False, 0)
@@ -1062,14 +1062,14 @@ CaricaMenu:
                 mbNoKeyUp = True
                 If Not loMessaggio9.SOLVILIN.TGSintesiVocale.WaitUntilDone(10) Then
                     If loValoriMessaggio3 = MessageBox.Valori.Yes Then
-                        AddHandler ingranditore.GotFocus, AddressOf AndrewSilenzioGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
                         moForm(miIndiceFormCorrente).ChiamaMenu("velocita", True, 0)
                     Else
-                        AddHandler ingranditore.GotFocus, AddressOf VelocitaGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1080,13 +1080,13 @@ CaricaMenu:
                     End If
                 Else
                     If loValoriMessaggio3 = MessageBox.Valori.Yes Then
-                        AddHandler ingranditore.GotFocus, AddressOf SintetizzatoreDiVoceGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).ChiudiMenu()
                     ElseIf loValoriMessaggio3 = MessageBox.Valori.No Then
-                        AddHandler ingranditore.GotFocus, AddressOf SchermoGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1094,7 +1094,7 @@ CaricaMenu:
                             moForm(miIndiceFormCorrente).ChiudiMenu()
                         Next
                     Else
-                        AddHandler ingranditore.GotFocus, AddressOf ConfigurazioneGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1127,14 +1127,14 @@ CaricaMenu:
                 mbNoKeyUp = True
                 If Not loMessaggio13.SOLVILIN.TGSintesiVocale.WaitUntilDone(10) Then
                     If loMessaggio16 = MessageBox.Valori.Yes Then
-                        AddHandler ingranditore.GotFocus, AddressOf AndrewSilenzioGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
                         moForm(miIndiceFormCorrente).ChiamaMenu("volume", True, 0)
                     Else
-                        AddHandler ingranditore.GotFocus, AddressOf VolumeGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1145,13 +1145,13 @@ CaricaMenu:
                     End If
                 Else
                     If loMessaggio16 = MessageBox.Valori.Yes Then
-                        AddHandler ingranditore.GotFocus, AddressOf SintetizzatoreDiVoceGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).ChiudiMenu()
                     ElseIf loMessaggio16 = MessageBox.Valori.No Then
-                        AddHandler ingranditore.GotFocus, AddressOf SchermoGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1159,7 +1159,7 @@ CaricaMenu:
                             moForm(miIndiceFormCorrente).ChiudiMenu()
                         Next
                     Else
-                        AddHandler ingranditore.GotFocus, AddressOf ConfigurazioneGotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1271,9 +1271,9 @@ CaricaMenu:
 
                 Select Case psIdMenu
                     Case "grandezzadellelettereingranditore"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf DimensioneCaratteriSelectedIndexChanged
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedGrandezzaDelleLettereIngranditore
                     Case "grandezzaordinari"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf GrandezzaOrdinariSelectedIndexChanged
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedGrandezzaOrdinari
                         AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyDown, AddressOf MenuKeyDownGrandezzaOrdinari
                 End Select
 
@@ -1416,17 +1416,17 @@ LeggiMenuDimensioni:
                 moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("violascuro"), psIdMenu & "|" & "violascuro", "", Nothing, False)
                 Select Case psIdMenu
                     Case "coloredellelettereingranditore"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeLIAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelleLettereIngranditore
                     Case "coloredellosfondoingranditore"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeSIAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelloSfondoIngranditore
                     Case "coloredelcursoreingranditore"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeCIAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelCursoreIngranditore
                     Case "coloredellelettereordinari"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeLOAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelleLettereOrdinari
                     Case "coloredellosfondoordinari"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeSOAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelloSfondoOrdinari
                     Case "coloredellosfondo"
-                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf CDeSAddehandler
+                        AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndexChanged, AddressOf MenuSelectedIndexChangedColoreDelloSfondo
                 End Select
 
                 ResizeOggetti()
@@ -1583,7 +1583,7 @@ LeggiMenuDimensioni:
             Case "ricerca"
 
                 loCampi = New Campi
-                loCampi.Aggiungi(TGStringhe.Traduzioni("dacercareinyoutube") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 255, "dacercareinyoutube", "", "", True, Nothing)
+                loCampi.Aggiungi(TGStringhe.Traduzioni("dacercareinyoutube") & ":", Campi.Tipo.Testo, 255, "dacercareinyoutube", "", "", True, Nothing)
                 loCampi.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 loCampi.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -1597,7 +1597,7 @@ LeggiMenuDimensioni:
                 ingranditore = loCampi.SOLVILIN.TGSintesiVocale.ing
                 laSelezione = loCampi.Chiama("")
                 mbNoKeyUp = True
-                AddHandler ingranditore.GotFocus, AddressOf CampoModificabileRitornoInvioGotFocus
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                 moPictureBoxIngranditore.Controls.Remove(loCampi.SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -1624,7 +1624,7 @@ LeggiMenuDimensioni:
 
             Case "scriviindirizzo"
                 loCampi = New Campi
-                loCampi.Aggiungi(TGStringhe.Traduzioni("indirizzodiunvideoyoutube") & ":", Campi.Tipo.PrenotazioneTastoInvioCampoModificabile, 0, "indirizzodiunvideoyoutube", "", "", True, Nothing)
+                loCampi.Aggiungi(TGStringhe.Traduzioni("indirizzodiunvideoyoutube") & ":", Campi.Tipo.Testo, 0, "indirizzodiunvideoyoutube", "", "", True, Nothing)
                 loCampi.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 loCampi.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -1638,7 +1638,7 @@ LeggiMenuDimensioni:
                 ingranditore = loCampi.SOLVILIN.TGSintesiVocale.ing
                 laSelezione = loCampi.Chiama("")
                 mbNoKeyUp = True
-                AddHandler ingranditore.GotFocus, AddressOf EditFocusgotFocus
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                 moPictureBoxIngranditore.Controls.Remove(loCampi.SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -1670,9 +1670,9 @@ LeggiMenuDimensioni:
                         loMessaggio.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = loMessaggio.SOLVILIN.TGSintesiVocale.ing
-                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok_, True, "")
+                        loMessaggio.Chiama(lsMessaggio, MessageBox.Bottoni.Ok, True, "")
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf EditFocusgotFocus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -1721,7 +1721,7 @@ LeggiMenuDimensioni:
                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                     moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                     ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                    AddHandler ingranditore.GotFocus, AddressOf YoutubeListeGotFocus
+                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                     moForm(miIndiceFormCorrente).ChiamaMenu("youtubeliste", False, 0)
                 End If
@@ -1766,7 +1766,7 @@ LeggiMenuDimensioni:
                     moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                     moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                     ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                    AddHandler ingranditore.GotFocus, AddressOf MenuGotFocus
+                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                     mbDuplica = True
 

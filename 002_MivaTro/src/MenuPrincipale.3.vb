@@ -356,7 +356,7 @@ Partial Public Class MenuPrincipale
 
         Me.BackColor = Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore)
         splSeparatore.BackColor = Color.LightGray
-        AddHandler Me.GotFocus, AddressOf ck
+        AddHandler Me.GotFocus, AddressOf IngranditoreGotFocus
 
         miIndiceFormCorrente = miIndiceForm
 
@@ -402,8 +402,8 @@ Partial Public Class MenuPrincipale
 
         moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
         ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-        AddHandler ingranditore.GotFocus, AddressOf cl
-        AddHandler ingranditore.Resize, AddressOf cm
+        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+        AddHandler ingranditore.Resize, AddressOf IngranditoreResize
 
         moForm(miIndiceFormCorrente).ChiamaMenu(lsIdMenu, False, False)
         mbDuplica = True

@@ -54,31 +54,31 @@ Partial Public Class MenuPrincipale
                         moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
 
-                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.SiNo, False, TGStringhe.Traduzioni("domanda"))
+                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
 
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuScriptMessBox ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" del script della messagebox Ricerca
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
-                        AddHandler ingranditore.Resize, AddressOf MenuResize ' per ridimensionare le altezze dei menu
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" del script della messagebox Ricerca
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
 
-                        If lRis = MessageBox.Valori.Si Then
-                            ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                        If lRis = MessageBox.Valori.Yes Then
+                            TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                            stListe = Query(stSql, "YoutubeListe")
+                            stListe = TGDataBase.Query(stSql, "YoutubeListe")
 
                             For i = 0 To UBound(moForm(miIndiceFormCorrente).TGVociMenuSelezionate)
                                 stVideo = CaricaParametriVideoYoutube(moForm(miIndiceFormCorrente).TGVociMenuSelezionate(i), True)
                                 stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & stListe.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
                                 TGDataBase.Command(stSql)
                             Next
-                            ChiudiConnessione()
+                            TGDataBase.ChiudiConnessione()
                             ' apro l'ultimo menu
                             lNumero = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Items.Count - (UBound(moForm(miIndiceFormCorrente).TGVociMenuSelezionate) + 1)
                             Dim stCancellato As String
@@ -112,27 +112,27 @@ Partial Public Class MenuPrincipale
                         MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.SiNo, False, TGStringhe.Traduzioni("domanda"))
+                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
 
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuScriptMessBox ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
-                        AddHandler ingranditore.Resize, AddressOf MenuResize ' per ridimensionare le altezze dei menu
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
-                        If lRis = MessageBox.Valori.Si Then
-                            ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                        If lRis = MessageBox.Valori.Yes Then
+                            TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                            stListe = Query(stSql, "YoutubeListe")
+                            stListe = TGDataBase.Query(stSql, "YoutubeListe")
                             stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & stListe.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
                             TGDataBase.Command(stSql)
-                            ChiudiConnessione()
+                            TGDataBase.ChiudiConnessione()
                             ' apro l'ultimo menu
                             Dim lNumero As Integer = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Items.Count - 1
                             If lNumero > 0 Then MessaggeBoxMivaTro("cancellato", True, "", "")
@@ -222,7 +222,7 @@ salvaVideoInUnaLista2:
                         Dim stListaOutput() As String = inserimentoInUnaListaWinDialog.Chiama("")
 
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della windialog
                         moPictureBoxIngranditore.Controls.Remove(inserimentoInUnaListaWinDialog.SOLVILIN.TGSintesiVocale.ing)
@@ -274,7 +274,7 @@ Frammento:
                         lista(1) = "creanuovalista"
                         Dim lRisultato As Integer = obj.Chiama(moPictureBoxIngranditore, "salvataggiovideoyoutubeinlista", lista, Nothing, False, "")
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della menudialog
                         moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
@@ -304,9 +304,9 @@ Frammento:
                                 moPictureBoxIngranditore.Controls.Add(obj.SOLVILIN.TGSintesiVocale.ing)
                                 ingranditore = obj.SOLVILIN.TGSintesiVocale.ing
                                 Dim listaDataSet As New DataSet
-                                ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                                TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                                 Dim stSQL As String = "Select NOMELISTA From YOUTUBELISTE Order By NOMELISTA"
-                                listaDataSet = Query(stSQL, "YoutubeListe")
+                                listaDataSet = TGDataBase.Query(stSQL, "YoutubeListe")
                                 If listaDataSet.Tables("YoutubeListe").Rows.Count > 0 Then
                                     ReDim lista(listaDataSet.Tables("YoutubeListe").Rows.Count - 1)
                                     Dim i As Integer
@@ -314,10 +314,10 @@ Frammento:
                                         lista(i) = listaDataSet.Tables("YoutubeListe").Rows(i).Item(0).ToString
                                     Next
                                 End If
-                                ChiudiConnessione()
+                                TGDataBase.ChiudiConnessione()
                                 lRisultato = obj.Chiama(moPictureBoxIngranditore, "youtubeliste", lista, Nothing, True, "")
                                 mbNoKeyUp = True
-                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                                 ' gestione ingranditore "separato" nello script della menudialog
                                 moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
@@ -347,12 +347,12 @@ Frammento:
                     Case "ascoltointeralista"
                         Dim listeDataset As New DataSet, stGuid As String, lNumeroVideo As Integer, lIdLista As Long
                         Dim stSql As String
-                        ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                        TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                         stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                        listeDataSet = Query(stSql, "YoutubeListe")
+                        listeDataSet = TGDataBase.Query(stSql, "YoutubeListe")
                         lIdLista = listeDataSet.Tables("YoutubeListe").Rows(lNumeroVideo).Item(0)
                         stSql = "Select IDVIDEO, DURATA From YOUTUBELISTEVIDEO Where IDLISTA=" & lIdLista & " Order By NRORDINE"
-                        listeDataSet = Query(stSql, "YoutubeListeVideo")
+                        listeDataSet = TGDataBase.Query(stSql, "YoutubeListeVideo")
                         If listeDataSet.Tables("YoutubeListeVideo").Rows.Count > 0 Then
                             ReDim msVociMenuSelezionate(listeDataSet.Tables("YoutubeListeVideo").Rows.Count - 1)
                             For lNumeroVideo = 0 To UBound(msVociMenuSelezionate)
@@ -363,7 +363,7 @@ Frammento:
                                 moForm(miIndiceFormCorrente).TGVociMenuSelezionate(lNumeroVideo) = msVociMenuSelezionate(lNumeroVideo)
                             Next
                         End If
-                        ChiudiConnessione()
+                        TGDataBase.ChiudiConnessione()
 
                         miVociMenuYoutubeSelezionate = 0
                         ' faccio partire il video
@@ -389,7 +389,7 @@ RifaiRinominaOutlook:
                         ingranditore = obj.SOLVILIN.TGSintesiVocale.ing
                         Dim stRinomina() As String = obj.Chiama("")
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della windialog
                         moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
@@ -454,27 +454,27 @@ RifaiRinominaOutlook:
                         MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.SiNo, False, TGStringhe.Traduzioni("domanda"))
+                        lRis = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
 
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuScriptMessBox ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
-                        AddHandler ingranditore.Resize, AddressOf MenuResize ' per ridimensionare le altezze dei menu
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
 
 
-                        If lRis = MessageBox.Valori.Si Then
-                            ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                        If lRis = MessageBox.Valori.Yes Then
+                            TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Delete From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
                             TGDataBase.Command(stSql)
-                            ChiudiConnessione()
+                            TGDataBase.ChiudiConnessione()
                             ' apro l'ultimo menu
                             For lRis = 0 To 2
                                 If UBound(moForm(miIndiceFormCorrente).TGMenu) = 0 Then
@@ -522,24 +522,24 @@ RifaiOrdinamento:
                         ingranditore = obj.SOLVILIN.TGSintesiVocale.ing
                         ' 20/04/2014
                         If mbRiordinaListe = False Then
-                            ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                            TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                            listeDataSet = Query(stSql, "YoutubeListe")
+                            listeDataSet = TGDataBase.Query(stSql, "YoutubeListe")
 
                             stSql = "Select IDVIDEO, TITOLO, DURATA, NRORDINE From YOUTUBELISTEVIDEO Where IDLISTA=" & listeDataSet.Tables("YoutubeListe").Rows(0).Item(0) & " Order By NRORDINE"
-                            listeDataSet = Query(stSql, "YoutubeListeVideo")
+                            listeDataSet = TGDataBase.Query(stSql, "YoutubeListeVideo")
                             ReDim stListeOrdiname(listeDataSet.Tables("YoutubeListeVideo").Rows.Count - 1)
                             ReDim stListe(listeDataSet.Tables("YoutubeListeVideo").Rows.Count - 1)
                             For lNumeroVideo = 0 To listeDataSet.Tables("YoutubeListeVideo").Rows.Count - 1
                                 stListeOrdiname(lNumeroVideo) = listeDataSet.Tables("YoutubeListeVideo").Rows(lNumeroVideo).Item(1)
                                 stListe(lNumeroVideo) = listeDataSet.Tables("YoutubeListeVideo").Rows(lNumeroVideo).Item(0) & "|#|" & listeDataSet.Tables("YoutubeListeVideo").Rows(lNumeroVideo).Item(1) & "|#|" & listeDataSet.Tables("YoutubeListeVideo").Rows(lNumeroVideo).Item(2) & "|#|" & listeDataSet.Tables("YoutubeListeVideo").Rows(lNumeroVideo).Item(3)
                             Next
-                            ChiudiConnessione()
+                            TGDataBase.ChiudiConnessione()
                         End If
                         Dim lVideo As Integer = obj.Chiama(moPictureBoxIngranditore, "ordinediascolto", stListeOrdiname, Nothing, True, "scegliunvideodaspostare")
                         ' FINE 20/04/2014
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della menudialog
                         moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
@@ -562,15 +562,15 @@ RifaiOrdinamento:
                                     MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                     moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                     ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                                    Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.SiNoAnnulla, False, TGStringhe.Traduzioni("domanda"))
+                                    Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
 
-                                    If stRisposta = MessageBox.Valori.Si Then
+                                    If stRisposta = MessageBox.Valori.Yes Then
                                         ' salvo l'ordinamento
                                         Dim listaDataSet As New DataSet
 
-                                        ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                                        TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                                         stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                                        listaDataSet = Query(stSql, "YoutubeListe")
+                                        listaDataSet = TGDataBase.Query(stSql, "YoutubeListe")
 
                                         stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & listaDataSet.Tables("YoutubeListe").Rows(0).Item(0)
                                         TGDataBase.Command(stSql)
@@ -580,12 +580,12 @@ RifaiOrdinamento:
                                             stSql = "Insert Into YOUTUBELISTEVIDEO ( IDLISTA, IDVIDEO, TITOLO, DURATA, NRORDINE) values (" & listaDataSet.Tables("YoutubeListe").Rows(0).Item(0) & "," & "'" & Replace(stSplit(0), "'", "''") & "'," & "'" & Replace(stSplit(1), "'", "''") & "'," & stSplit(2) & "," & lNumeroVideo & ")"
                                             TGDataBase.Command(stSql)
                                         Next lNumeroVideo
-                                        ChiudiConnessione()
+                                        TGDataBase.ChiudiConnessione()
                                         MessaggeBoxMivaTro("lordinamentoestatosalvato", True, "", "")
                                     End If
                                     mbNoKeyUp = True
                                     ' gestione ingranditore "separato" nello script della messagebox salvaordinamentoplaylist
-                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuScriptMessBox ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                                     AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                                     moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -641,7 +641,7 @@ SceltaOrdinamentoLista:
                         Dim lSposta As Integer = obj2.Chiama(moPictureBoxIngranditore, "spostamentodi|#extra#|" & stListeOrdiname(lVideo), stArraySposta, Nothing, False, "")
 
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocusSuSdC  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della menudialog
                         moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
@@ -786,10 +786,10 @@ SceltaOrdinamentoLista:
                                 MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                 moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                 ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                                Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.SiNoAnnulla, False, TGStringhe.Traduzioni("domanda"))
+                                Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
 
                                 Select Case stRisposta
-                                    Case MessageBox.Valori.Si ' vuole aggiornare MivaTro
+                                    Case MessageBox.Valori.Yes ' vuole aggiornare MivaTro
                                         Dim ObjNet As Internet, stV As String, stRV As String, stValori() As String
                                         ObjNet = New Internet
 
@@ -822,7 +822,7 @@ SceltaOrdinamentoLista:
                                         MessBox2.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(MessBox2.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = MessBox2.SOLVILIN.TGSintesiVocale.ing
-                                        Dim stRisp As MessageBox.Valori = MessBox2.Chiama(stMessaggio, MessageBox.Bottoni.SiNo, False, TGStringhe.Traduzioni("domanda"))
+                                        Dim stRisp As MessageBox.Valori = MessBox2.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
 
                                         MessBox2 = New MessageBox
                                         ' gestione ingranditore "separato" nello script della messagebox Update
@@ -836,7 +836,7 @@ SceltaOrdinamentoLista:
                                         moPictureBoxIngranditore.Controls.Add(MessBox2.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = MessBox2.SOLVILIN.TGSintesiVocale.ing
 
-                                        If stRisp = MessageBox.Valori.Si Then
+                                        If stRisp = MessageBox.Valori.Yes Then
                                             mbRiavviaPerUpdate = True
                                             stMessaggio = TGStringhe.Traduzioni("ilprogrammastaperessereriavviato")
                                         Else
@@ -851,7 +851,7 @@ SceltaOrdinamentoLista:
                                     Case Else ' ha annullato quindi torna al menu principale
                                         mbNoKeyUp = True
                                         ' gestione ingranditore "separato" nello script della messagebox Update
-                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreImpostaFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
+                                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
@@ -879,9 +879,9 @@ SceltaOrdinamentoLista:
                     If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "youtubeliste" Then
                         Dim listaDataSet As New DataSet
                         ' 13/04/2014
-                        ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
+                        TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                         Dim stSQL As String = "Select NOMELISTA From YOUTUBELISTE Order By NOMELISTA"
-                        listaDataSet = Query(stSQL, "YoutubeListe")
+                        listaDataSet = TGDataBase.Query(stSQL, "YoutubeListe")
                         If listaDataSet.Tables("YoutubeListe").Rows.Count > 0 Then
                             Dim i As Integer
                             For i = 0 To listaDataSet.Tables("YoutubeListe").Rows.Count - 1
@@ -889,7 +889,7 @@ SceltaOrdinamentoLista:
                                 moForm(miIndiceFormCorrente).TGVociMenuLettura(i) = listaDataSet.Tables("YoutubeListe").Rows(i).Item(0).ToString
                             Next
                         End If
-                        ChiudiConnessione()
+                        TGDataBase.ChiudiConnessione()
 
                     End If
                     ' FINE 13/04/2014

@@ -4,7 +4,6 @@ Imports System.Net
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
-Imports Utility.ModifyRegistry
 Imports System.Data.SqlClient
 
 Partial Public Class MenuPrincipale
@@ -350,7 +349,7 @@ Partial Public Class MenuPrincipale
             moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
             ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
             AddHandler ingranditore.GotFocus, AddressOf ingranditoreGotFocus
-            AddHandler ingranditore.Resize, AddressOf ingranditoreSizeChanged
+            AddHandler ingranditore.Resize, AddressOf IngranditoreResize
             moForm(miIndiceFormCorrente).ChiamaMenu(psIdMenu, False, 0)
             mbDuplica = True
         End If

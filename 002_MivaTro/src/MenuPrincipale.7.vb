@@ -48,12 +48,12 @@ Partial Public Class MenuPrincipale
             oMessageBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(SOLVILIN.ConvertiColore(SOLVILIN.TGColoreDelloSfondoIngranditore))
             moPictureBoxIngranditore.Controls.Add(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
             ingranditore = oMessageBox.SOLVILIN.TGSintesiVocale.ing
-            oMessageBox.Chiama(sMessage, SOLVILIN.MessageBox.Bottoni.Ok, True, "")
+            oMessageBox.Chiama(sMessage, Global.SOLVILIN.MessageBox.Bottoni.Ok, True, "")
             ' From here until the menu is announced again, key-up events are ignored so the key
             ' that closed the box does not act on the menu.
             mbNoKeyUp = True
-            AddHandler ingranditore.GotFocus, AddressOf IngranditoreGuadagnaFocus
-            AddHandler ingranditore.Resize, AddressOf IngranditoreCambiaDimensione
+            AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+            AddHandler ingranditore.Resize, AddressOf IngranditoreResize
             moPictureBoxIngranditore.Controls.Remove(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
 
             moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not SOLVILIN.TGIngranditoreDisattivato
@@ -110,10 +110,10 @@ Partial Public Class MenuPrincipale
                         oMessageBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(SOLVILIN.ConvertiColore(SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = oMessageBox.SOLVILIN.TGSintesiVocale.ing
-                        oMessageBox.Chiama(sMessage, SOLVILIN.MessageBox.Bottoni.Ok, True, "")
+                        oMessageBox.Chiama(sMessage, Global.SOLVILIN.MessageBox.Bottoni.Ok, True, "")
                         mbNoKeyUp = True
-                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGuadagnaFocus
-                        AddHandler ingranditore.Resize, AddressOf IngranditoreCambiaDimensione
+                        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+                        AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
 
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not SOLVILIN.TGIngranditoreDisattivato
@@ -150,10 +150,10 @@ Partial Public Class MenuPrincipale
                     oMessageBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(SOLVILIN.ConvertiColore(SOLVILIN.TGColoreDelloSfondoIngranditore))
                     moPictureBoxIngranditore.Controls.Add(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
                     ingranditore = oMessageBox.SOLVILIN.TGSintesiVocale.ing
-                    oMessageBox.Chiama(sMessage, SOLVILIN.MessageBox.Bottoni.Ok, True, "")
+                    oMessageBox.Chiama(sMessage, Global.SOLVILIN.MessageBox.Bottoni.Ok, True, "")
                     mbNoKeyUp = True
-                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGuadagnaFocus
-                    AddHandler ingranditore.Resize, AddressOf IngranditoreCambiaDimensione
+                    AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+                    AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                     moPictureBoxIngranditore.Controls.Remove(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
 
                     moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not SOLVILIN.TGIngranditoreDisattivato
@@ -215,8 +215,8 @@ Partial Public Class MenuPrincipale
                 ' EliminaCaratteriFile, plus ".mp3". An empty result means no path was chosen.
                 sTemp = oGestioneFile.Chiama(moPictureBoxIngranditore, TGStringhe.EliminaCaratteriFile(msYoutubeTitle) & ".mp3")
                 mbNoKeyUp = True
-                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGuadagnaFocus
-                AddHandler ingranditore.Resize, AddressOf IngranditoreCambiaDimensione
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+                AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                 moPictureBoxIngranditore.Controls.Remove(oGestioneFile.SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not SOLVILIN.TGIngranditoreDisattivato
@@ -268,7 +268,7 @@ Partial Public Class MenuPrincipale
             ' The player is disabled so it takes no keyboard or mouse input.
             moPlayerYoutube.Enabled = False
             Me.Controls.Add(moPlayerYoutube)
-            AddHandler moPlayerYoutube.GotFocus, AddressOf MoPlayerYoutube_GotFocus
+            AddHandler moPlayerYoutube.GotFocus, AddressOf PlayerYoutubeGotFocus
             ' Called before the URL is built, so any parameters it loads for the first selected
             ' item are in place when Navigate uses msIdVideoYoutube.
             GestioneMultiplaYoutube(False)
@@ -354,10 +354,10 @@ Partial Public Class MenuPrincipale
         oMessageBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(SOLVILIN.ConvertiColore(SOLVILIN.TGColoreDelloSfondoIngranditore))
         moPictureBoxIngranditore.Controls.Add(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
         ingranditore = oMessageBox.SOLVILIN.TGSintesiVocale.ing
-        oMessageBox.Chiama(sMessage, SOLVILIN.MessageBox.Bottoni.Ok, True, "")
+        oMessageBox.Chiama(sMessage, Global.SOLVILIN.MessageBox.Bottoni.Ok, True, "")
         mbNoKeyUp = True
-        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGuadagnaFocus
-        AddHandler ingranditore.Resize, AddressOf IngranditoreCambiaDimensione
+        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+        AddHandler ingranditore.Resize, AddressOf IngranditoreResize
         moPictureBoxIngranditore.Controls.Remove(oMessageBox.SOLVILIN.TGSintesiVocale.ing)
 
         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not SOLVILIN.TGIngranditoreDisattivato

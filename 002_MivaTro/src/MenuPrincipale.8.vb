@@ -68,8 +68,8 @@ Partial Public Class MenuPrincipale
 
             moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
             ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-            AddHandler ingranditore.GotFocus, AddressOf Gotf
-            AddHandler ingranditore.Resize, AddressOf UIResize
+            AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+            AddHandler ingranditore.Resize, AddressOf IngranditoreResize
 
             moForm(miIndiceFormCorrente).ChiamaMenu("videoyoutubepreferiti", False, 0)
             mbDuplica = True
@@ -172,8 +172,8 @@ Partial Public Class MenuPrincipale
                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                AddHandler ingranditore.GotFocus, AddressOf Gotf
-                AddHandler ingranditore.Resize, AddressOf UIResize
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+                AddHandler ingranditore.Resize, AddressOf IngranditoreResize
 
                 moForm(miIndiceFormCorrente).ChiamaMenu("videoyoutuberecenti", False, 0)
                 mbDuplica = True
@@ -243,8 +243,8 @@ Partial Public Class MenuPrincipale
                 moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-                AddHandler ingranditore.GotFocus, AddressOf Gotf
-                AddHandler ingranditore.Resize, AddressOf UIResize
+                AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+                AddHandler ingranditore.Resize, AddressOf IngranditoreResize
 
                 moForm(miIndiceFormCorrente).ChiamaMenu("ricercheinyoutuberecenti", False, 0)
                 mbDuplica = True
@@ -290,11 +290,11 @@ Partial Public Class MenuPrincipale
             ' The Access date literal is written month first, without zero padding, as #M/D/YYYY
             ' H:M:S#.
             lsSql = "Insert Into YOUTUBERECENTI ( IDVIDEO, TITOLO, DURATA, DATAASCOLTO) values ('" & Replace(msIdVideoYoutube, "'", "''") _
-                & "','" & Replace(msYoutubeTitle, "'", "''") & "'," & miSecondiVideoYoutube & ",#" & Month(Now()) & "/" & Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "#)"
+                & "','" & Replace(msYoutubeTitle, "'", "''") & "'," & miSecondiVideoYoutube & ",#" & Month(Now()) & "/" & DateAndTime.Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "#)"
 
         Else
 
-            lsSql = "Update YOUTUBERECENTI set DATAASCOLTO=#" & Month(Now()) & "/" & Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "# Where IDVIDEO='" & Replace(msIdVideoYoutube, "'", "''") & "'"
+            lsSql = "Update YOUTUBERECENTI set DATAASCOLTO=#" & Month(Now()) & "/" & DateAndTime.Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "# Where IDVIDEO='" & Replace(msIdVideoYoutube, "'", "''") & "'"
 
         End If
 
@@ -331,10 +331,10 @@ Partial Public Class MenuPrincipale
             End If
 
             lsSql = "Insert Into YOUTUBERICERCHERECENTI ( CHIAVERICERCA, DATARICERCA) values ('" & Replace(psChiaveRicerca, "'", "''") _
-                & "',#" & Month(Now()) & "/" & Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "#)"
+                & "',#" & Month(Now()) & "/" & DateAndTime.Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "#)"
         Else
 
-            lsSql = "Update YOUTUBERICERCHERECENTI set DATARICERCA=#" & Month(Now()) & "/" & Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "# Where CHIAVERICERCA='" & Replace(psChiaveRicerca, "'", "''") & "'"
+            lsSql = "Update YOUTUBERICERCHERECENTI set DATARICERCA=#" & Month(Now()) & "/" & DateAndTime.Day(Now()) & "/" & Year(Now()) & " " & Hour(Now()) & ":" & Minute(Now()) & ":" & Second(Now()) & "# Where CHIAVERICERCA='" & Replace(psChiaveRicerca, "'", "''") & "'"
 
         End If
 
@@ -375,11 +375,11 @@ Partial Public Class MenuPrincipale
 
         'Setto il messagebox come ingranditore corrente
         ingranditore = loMessageBox.SOLVILIN.TGSintesiVocale.ing
-        loMessageBox.Chiama(psVoce, SOLVILIN.MessageBox.Bottoni.oks, True, "")
+        loMessageBox.Chiama(psVoce, Global.SOLVILIN.MessageBox.Bottoni.Ok, True, "")
         ' KeyUp handling is suppressed until the menu has been read again.
         mbNoKeyUp = True
-        AddHandler ingranditore.GotFocus, AddressOf Gotf
-        AddHandler ingranditore.Resize, AddressOf UIResize
+        AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
+        AddHandler ingranditore.Resize, AddressOf IngranditoreResize
 
         moPictureBoxIngranditore.Controls.Remove(loMessageBox.SOLVILIN.TGSintesiVocale.ing)
         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato

@@ -97,6 +97,21 @@ Partial Public Class MenuPrincipale
         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
     End Sub
 
+    ''' <summary>
+    ''' A magnifier changed size: the menus are laid out again. ResizeOggetti resizes the magnifier
+    ''' itself, so a nested call is skipped.
+    ''' </summary>
+    Private Sub IngranditoreResize()
+        Static lbResizeInCorso As Boolean
+        If lbResizeInCorso Then Exit Sub
+        lbResizeInCorso = True
+        Try
+            ResizeOggetti()
+        Finally
+            lbResizeInCorso = False
+        End Try
+    End Sub
+
     Private Sub MenuClick(sender As Object, e As EventArgs)
         ResizeOggetti()
         ' The enlarged display shows the selected item of the deepest menu.
