@@ -601,6 +601,7 @@ Partial Public Class Campi
             'Se premo contemporaneamente i tasti CTRL + C
         ElseIf e.Control = True AndAlso e.KeyCode = Keys.C Then
             CampoCopiato(moTxtCampo(liIndex))
+            e.SuppressKeyPress = True
 
         Else
 

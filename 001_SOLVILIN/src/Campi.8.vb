@@ -470,7 +470,7 @@ Partial Public Class Campi
         Next liI
         ' Set so the LostFocus raised while the form is disposed neither stores nor reads a value.
         mbNoFocusExit = True
-        Me.Dispose()
+        Me.BeginInvoke(New MethodInvoker(AddressOf Dispose))
     End Sub
 
     ''' <summary>

@@ -204,14 +204,14 @@ Public Class GestioneFile
                             ' Items show names relative to msDisco. The id keeps the full path
                             ' after sceltadeldisco|, and the Enter handler uses it as the new
                             ' msDisco.
-                            ReDim TGVociMenu(Directory.GetDirectories(msDisco + "\").Count - 1)
+                            ReDim TGVociMenu(Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\").Count - 1)
                             If SOLVILIN.TGLingua = "IT" Then
-                                ReDim TGVociMenuLettura(Directory.GetDirectories(msDisco + "\").Count - 1)
+                                ReDim TGVociMenuLettura(Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\").Count - 1)
                             End If
-                            For Each Cartella As String In Directory.GetDirectories(msDisco + "\")
-                                TGMenu.Items.Add(Replace(Cartella, msDisco + "\", ""))
-                                TGVociMenu(conta) = "sceltadeldisco|" + Cartella
-                                TGVociMenuLettura(conta) = Replace(Cartella, msDisco + "\", "")
+                            For Each Cartella As String In Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\")
+                                TGMenu.Items.Add(IO.Path.GetFileName(Cartella))
+                                TGVociMenu(conta) = "sceltadeldisco|" + IO.Path.Combine(msDisco, IO.Path.GetFileName(Cartella))
+                                TGVociMenuLettura(conta) = IO.Path.GetFileName(Cartella)
                                 conta = conta + 1
                             Next Cartella
                     End Select
@@ -233,7 +233,7 @@ Public Class GestioneFile
                                 TGNomeMenu.Text = DataSet.Tables("Query").Rows(0)(0).ToString
                             End If
                         Case "sceltadeldisco"
-                            If Len(msDisco) = 2 Then
+                            If Len(msDisco) <= 2 Then
                                 mbDiscoSelezionato = True
                                 If SOLVILIN.TGLingua = "IT" Then
                                     TGNomeMenu.Text = Trim(TGStringhe.EliminaAccenti(Replace(msDisco, ":", "") + ", " + TGStringhe.Traduzioni("radice")))
@@ -249,15 +249,15 @@ Public Class GestioneFile
                                         TGNomeMenu.Text = TGStringhe.Traduzioni("cartella") + ": " + msCartella
                                     End If
                                 Else
-                                    ' Drops the drive prefix, for example C:\A\B becomes A\B.
-                                    ' Mid(..., 4, ...) below drops the same three characters from
+                                    ' Drops the path root, for example C:\A\B becomes A\B.
+                                    ' Mid(..., root length + 1, ...) below drops the same root from
                                     ' the special folder paths so they can be matched against
                                     ' msCartella.
-                                    msCartella = Replace(msDisco, Mid(msDisco, 1, 1) + ":\", "")
-                                    If InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), 4, Len(msDisco))) > 0 Or InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), 4, Len(msDisco))) > 0 Or InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), 4, Len(msDisco))) > 0 Then
-                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), 4, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("documenti"))))
-                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), 4, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("desktop"))))
-                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), 4, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("masterizzatore"))))
+                                    msCartella = Mid(msDisco, Len(IO.Path.GetPathRoot(msDisco)) + 1)
+                                    If InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msDisco))) > 0 Or InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msDisco))) > 0 Or InStr(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msDisco))) > 0 Then
+                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("documenti"))))
+                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.Desktop), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("desktop"))))
+                                        msCartella = Replace(msCartella, Mid(Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), Len(IO.Path.GetPathRoot(msDisco)) + 1, Len(msCartella)), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("masterizzatore"))))
                                         If SOLVILIN.TGLingua = "IT" Then
                                             TGNomeMenu.Text = Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("cartella") + ": " + msCartella))
                                         Else
@@ -289,7 +289,7 @@ Public Class GestioneFile
                         ' list opened from that row from being empty, which SetSelected(0) at the
                         ' end of CreaMenu needs.
                         If DataSet.Tables("Query").Rows(i)(1).ToString = "cartelle|" Then
-                            For Each Cartella As String In Directory.GetDirectories(msDisco + "\")
+                            For Each Cartella As String In Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\")
                                 mbContinua = True
                             Next Cartella
                         Else
@@ -302,7 +302,7 @@ Public Class GestioneFile
                             ' If the row is then not added, the next row overwrites that slot.
                             ReDim Preserve TGDettagliMenu(TGMenu.Items.Count)
                             TGDettagliMenu(TGMenu.Items.Count) = DataSet.Tables("Query").Rows(i)(3).ToString
-                            If Len(msDisco) = 2 Then
+                            If Len(msDisco) <= 2 Then
                                 msVoceMenu = Replace(msDisco, ":", "") + ", " + TGStringhe.Traduzioni("radice")
                             Else
                                 If Not msCartelleSpeciali = "" Then
@@ -490,11 +490,11 @@ Public Class GestioneFile
                     If mbNuovaCartella Then
                         Dim y As Integer
                         Dim z As Integer = 1
-                        ' Finds the position of the last backslash in msDisco. The search starts
+                        ' Finds the position of the last separator in msDisco. The search starts
                         ' at z + 1, so position 1 is never tested. Example: C:\A\B gives 3, then
                         ' 5, then 0, leaving y = 5.
                         While Not z = 0
-                            z = InStr(z + 1, msDisco, "\")
+                            z = InStr(z + 1, msDisco, IO.Path.DirectorySeparatorChar)
                             If Not z = 0 Then
                                 y = z
                             End If
@@ -550,7 +550,7 @@ Public Class GestioneFile
                         Dim TGCampi As Campi = New Campi
                         If Not Trim(msFile) = "" Then
                             If Not Trim(msDisco) = "" Then
-                                msPathFile = msDisco + "\" + msFile
+                                msPathFile = IO.Path.Combine(msDisco, msFile)
                             Else
                                 ' With no folder chosen yet, the suggestion uses the Windows
                                 ' drive, the first two characters of WINDIR, giving for example
@@ -691,7 +691,7 @@ Public Class GestioneFile
                             DataBase.Command(msQuery)
                         End If
                         DataBase.ChiudiConnessione()
-                        msPathFile = msDisco + "\" + msFile
+                        msPathFile = IO.Path.Combine(msDisco, msFile)
                         If File.Exists(msPathFile) Then
                             Dim TGMessageBox As New MessageBox
                             TGMessageBox.SOLVILIN.TGSintesiVocale.ing.Dock = SOLVILIN.TGPosizioneIngranditore
@@ -740,7 +740,7 @@ Public Class GestioneFile
                         If Not Trim(msPathFile) = "" Then
                             ' The typed name is relative to the current folder. Example: msDisco
                             ' C:\A with name f.txt gives C:\A\f.txt.
-                            msPathFile = msDisco + "\" + msPathFile
+                            msPathFile = IO.Path.Combine(msDisco, msPathFile)
                             If File.Exists(msPathFile) Then
                                 Dim TGMessageBox As New MessageBox
                                 TGMessageBox.SOLVILIN.TGSintesiVocale.ing.Dock = SOLVILIN.TGPosizioneIngranditore
@@ -803,7 +803,7 @@ Public Class GestioneFile
                         If Not Trim(z(0)) = "" Then
                             ' msDisco is moved into the new folder before the existence check, so
                             ' an existing folder is entered exactly like a newly created one.
-                            msDisco = msDisco + "\" + z(0)
+                            msDisco = IO.Path.Combine(msDisco, z(0))
                             If System.IO.Directory.Exists(msDisco) Then
                                 Dim TGMessageBox As New MessageBox
                                 TGMessageBox.SOLVILIN.TGSintesiVocale.ing.Dock = SOLVILIN.TGPosizioneIngranditore
@@ -998,7 +998,7 @@ Public Class GestioneFile
                                     If msDisco = System.Environment.GetFolderPath(Environment.SpecialFolder.CDBurning) Then
                                         msCartelleSpeciali = "masterizzatore"
                                     End If
-                                    If Len(msDisco) = 2 Then
+                                    If Len(msDisco) <= 2 Then
                                         CreaMenu("cartelle|" + msDisco, Replace(msDisco, ":", "") + ", " + TGStringhe.Traduzioni("radice") + ", " + TGStringhe.Traduzioni("cartelle"))
                                     Else
                                         ' This local shadows the field msCartelleSpeciali and only
@@ -1019,7 +1019,7 @@ Public Class GestioneFile
                                 Case "confermacartellarecente"
                                     ' msValore(1) is the stored folder path, not the display text
                                     ' with translated special folder names.
-                                    msPathFile = msValore(1) + "\" + msFile
+                                    msPathFile = IO.Path.Combine(msValore(1), msFile)
                                     Me.Dispose()
                             End Select
                         End If

@@ -449,8 +449,8 @@ Public Class MenuDialog
 
 				miValoreDiRitorno = -1
 
-				' Disposing ends ShowDialog, and Chiama then returns miValoreDiRitorno.
-				Me.Dispose()
+				' Closing ends ShowDialog, and Chiama then returns miValoreDiRitorno.
+				Me.Close()
 
 			Case Keys.Up
 
@@ -477,7 +477,7 @@ Public Class MenuDialog
 
 				miValoreDiRitorno = TGMenu.SelectedIndex
 
-				Me.Dispose()
+				Me.Close()
 
 		End Select
 

@@ -183,7 +183,7 @@ Public Class MessageBox
     Sub ButtonClick(sender As Object, e As EventArgs)
         ' 0 is Valori.Ok.
         miValore = 0
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Sub ButtonGotFocus(sender As Object, e As EventArgs)
@@ -199,7 +199,7 @@ Public Class MessageBox
         ' With pbChiudiForm set, the form closes once the text has been read, without waiting for
         ' a choice.
         If mbChiudiForm = True Then
-            Me.Dispose()
+            Me.Close()
         Else
             sTemp = TGStringhe.Traduzioni("ok")
 
@@ -255,14 +255,14 @@ Public Class MessageBox
                                 miValore = Bottoni.OkCancel
                         End Select
                 End Select
-                Me.Dispose()
+                Me.Close()
             ' Left moves the selection one item back. VaiAvanti makes SelectedIndexChanged step
             ' forward again, and the result is always Cancel.
             Case Keys.Escape, Keys.Left
                 mbMenuVaiAvanti = True
                 mbNonLeggere = True
                 miValore = Bottoni.OkCancel
-                Me.Dispose()
+                Me.Close()
         End Select
     End Sub
 
@@ -334,7 +334,7 @@ Public Class MessageBox
         Loop Until SOLVILIN.TGSintesiVocale.WaitUntilDone(10) = True
 
         If mbChiudiForm = True Then
-            Me.Dispose()
+            Me.Close()
         Else
             sTemp = TGStringhe.Traduzioni(moLstButton.SelectedItem)
 

@@ -1099,6 +1099,9 @@ CaricaMenu:
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                     End If
+                    moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
+                    moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Visible = True
+                    moForm(miIndiceFormCorrente).ChiamaMenu(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag, True, 0)
                 End If
                 mbNoKeyUp = False
             Case "volume|1", "volume|2", "volume|3", "volume|4", "volume|5", "volume|6", "volume|7", "volume|8", "volume|9", "volume|10", "volume|11", "volume|12", "volume|13", "volume|14", "volume|15", "volume|16", "volume|17", "volume|18", "volume|19", "volume|20"
@@ -1164,6 +1167,9 @@ CaricaMenu:
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                     End If
+                    moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
+                    moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Visible = True
+                    moForm(miIndiceFormCorrente).ChiamaMenu(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag, True, 0)
                 End If
                 mbNoKeyUp = False
             Case "disattivati"

@@ -90,9 +90,7 @@ Partial Public Class MenuPrincipale
     End Sub
 
     Private Sub MenuKeyDownGrandezzaOrdinari(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-        If e.KeyCode = Keys.Left Or e.KeyCode = Keys.Right Then
-            mbNoSelectChangeGrandezzaOrdinari = True
-        End If
+        mbNoSelectChangeGrandezzaOrdinari = (e.KeyCode = Keys.Left Or e.KeyCode = Keys.Right)
     End Sub
 
     Private Sub MenuSelectedIndexChangedVolume()

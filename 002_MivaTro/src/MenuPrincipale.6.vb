@@ -231,6 +231,8 @@ Exit_Tick:
 
         tmrYoutubeState.Enabled = True
         moDocumentoHTML = moPlayerYoutube.Document
+        ' With no page rendered (a WebBrowser without an engine) there is no player to load.
+        If moDocumentoHTML Is Nothing Then Exit Sub
         lHtmlElement = moDocumentoHTML.GetElementById("search")
         lHtmlElement.SetAttribute("value", msIdVideoYoutube)
         lHtmlElement = moDocumentoHTML.GetElementById("seconds")

@@ -265,8 +265,9 @@ Partial Public Class MenuPrincipale
             moPlayerYoutube.Width = Me.Width / 2 - SystemInformation.Border3DSize.Width * 4
             moPlayerYoutube.Height = moForm(0).Height + SystemInformation.Border3DSize.Width
             moPlayerYoutube.ScrollBarsEnabled = False
-            ' The player is disabled so it takes no keyboard or mouse input.
-            moPlayerYoutube.Enabled = False
+            ' The player is disabled so it takes no keyboard or mouse input (through Control: Mono's
+            ' WebBrowser hides Enabled with a setter that throws).
+            CType(moPlayerYoutube, Control).Enabled = False
             Me.Controls.Add(moPlayerYoutube)
             AddHandler moPlayerYoutube.GotFocus, AddressOf PlayerYoutubeGotFocus
             ' Called before the URL is built, so any parameters it loads for the first selected

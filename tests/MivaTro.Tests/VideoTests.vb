@@ -1,0 +1,260 @@
+Imports System.Reflection
+
+' The video section behind the licence, driven with the keys. The licence check stays in force: each
+' test opens the video menu as the program's licensed branch does, calling the program's own
+' (Private) NuovoMenu("youtube"). Searches are answered by the web stand-in's catalogue.
+Public Class VideoTests
+    Implements IClassFixture(Of CartellaProgramma)
+
+    Private ReadOnly msDataBase As String
+
+    Public Sub New(poCartella As CartellaProgramma)
+        Web.ServerWeb.Registra()
+        msDataBase = poCartella.Cartella & "\DataBase\Impostazioni.mdb"
+    End Sub
+
+    ''' <summary>The program's NuovoMenu, called as the program calls it.</summary>
+    Private Shared Sub NuovoMenu(poMenu As MivaTro.MenuPrincipale, psIdMenu As String)
+        GetType(MivaTro.MenuPrincipale).GetMethod("NuovoMenu", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(poMenu, New Object() {psIdMenu, False, False})
+        Programma.Attendi(500)
+    End Sub
+
+    Private Function ApriVideo() As MivaTro.MenuPrincipale
+        Dim loMenu = Programma.Avvia()
+        NuovoMenu(loMenu, "youtube")
+        Return loMenu
+    End Function
+
+    ''' <summary>
+    ''' The listening menu. Its entry appears in the video menu once the player page reports the video
+    ''' playing; Mono renders no page here, so the test opens it as the program does when that entry is
+    ''' chosen. The video is the one chosen with the keys; its title would come from the page.
+    ''' </summary>
+    Private Shared Sub ApriAscolto(poMenu As MivaTro.MenuPrincipale)
+        NuovoMenu(poMenu, "ascoltoyoutube")
+        Assert.Equal("ascoltoyoutube", Programma.MenuCorrente(poMenu).Tag)
+    End Sub
+
+    ''' <summary>
+    ''' After a dialog of the library closes, Mono here often leaves no window, or no menu, with the
+    ''' keyboard (Windows gives it back to the menu): the test gives it back, as a click on the menu would.
+    ''' </summary>
+    Private Shared Sub Riattiva(poMenu As MivaTro.MenuPrincipale)
+        Process.Start("xdotool", "search --name ^MivaTro$ windowactivate --sync").WaitForExit()
+        Programma.MenuCorrente(poMenu).Focus()
+        Programma.Attendi(300)
+    End Sub
+
+    ''' <summary>Types words in the search form and returns to the results.</summary>
+    Private Shared Sub Cerca(poMenu As MivaTro.MenuPrincipale, psParole As String)
+        Programma.Premi("Return", "=" & psParole, "Return")
+        Riattiva(poMenu)
+    End Sub
+
+    Private Function Voci(poMenu As MivaTro.MenuPrincipale) As String()
+        Dim loForm = poMenu.moForm(poMenu.miIndiceFormCorrente)
+        Return loForm.TGVociMenu.Take(Programma.MenuCorrente(poMenu).Items.Count).ToArray()
+    End Function
+
+    Private Function Titoli(poMenu As MivaTro.MenuPrincipale) As String()
+        Return Programma.MenuCorrente(poMenu).Items.Cast(Of Object).Select(Function(loVoce) Trim(loVoce.ToString)).ToArray()
+    End Function
+
+    ''' <summary>What the magnifier of the current menu window shows while the keys are pressed.</summary>
+    Private Function Mostrato(poMenu As MivaTro.MenuPrincipale, ParamArray pasTasti() As String) As List(Of String)
+        Dim loTesti As New List(Of String)
+        Dim loIngranditore As Control = poMenu.moForm(poMenu.miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Controls(0)
+        Dim loGestore As EventHandler = Sub() loTesti.Add(Trim(loIngranditore.Text))
+        AddHandler loIngranditore.TextChanged, loGestore
+        Programma.Premi(pasTasti)
+        RemoveHandler loIngranditore.TextChanged, loGestore
+        Return loTesti
+    End Function
+
+    Private Function Dati(psSql As String) As String()
+        Dim loDb As New SOLVILIN.DataBase
+        loDb.ApriConnessione(msDataBase)
+        Dim loRighe = loDb.Query(psSql, "Dati").Tables("Dati").Rows.Cast(Of DataRow).Select(Function(loRiga) String.Join("|", loRiga.ItemArray)).ToArray()
+        loDb.ChiudiConnessione()
+        Return loRighe
+    End Function
+
+    Private Sub Esegui(ParamArray pasSql() As String)
+        Dim loDb As New SOLVILIN.DataBase
+        loDb.ApriConnessione(msDataBase)
+        For Each lsSql In pasSql
+            Assert.True(loDb.Command(lsSql), lsSql)
+        Next
+        loDb.ChiudiConnessione()
+    End Sub
+
+    Private Shared Function Data(piMinuto As Integer) As String
+        Return "#1/2/2024 10:" & piMinuto & ":0#"
+    End Function
+
+    ''' <summary>The player is the program's WebBrowser, added to the main window when a video starts.</summary>
+    Private Shared Function Player(poMenu As MivaTro.MenuPrincipale) As WebBrowser
+        Return poMenu.Controls.OfType(Of WebBrowser).SingleOrDefault()
+    End Function
+
+    <Fact>
+    Public Sub RicercaElencaITitoliConLaDurataESiSalva()
+        Esegui("Delete From YOUTUBERICERCHERECENTI")
+        Dim loMenu = ApriVideo()
+        Try
+            ' An empty search is refused by the form; Esc leaves it, and nothing changes.
+            Programma.Premi("Return", "Return", "Escape")
+            Riattiva(loMenu)
+            Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Empty(Dati("Select CHIAVERICERCA From YOUTUBERICERCHERECENTI"))
+
+            Cerca(loMenu, "pianoforte")
+            Assert.Equal("ricercarisultatiyoutube", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Equal({"Concerto per pianoforte in la minore - primo movimento", "Il gatto che suona il pianoforte", "Sonata per violino e pianoforte"}, Titoli(loMenu))
+            Assert.Equal("linkvideoyoutube|#link#|/watch?v=Xb7pL0wNc5E|#secondi#|754", Voci(loMenu)(0))
+            ' F1 reads the item's details: its duration in words.
+            Assert.Contains("12 minuti, e 34 secondi", Mostrato(loMenu, "F1"))
+            Assert.Equal({"pianoforte"}, Dati("Select CHIAVERICERCA From YOUTUBERICERCHERECENTI"))
+
+            ' Choosing a video starts the player path: the player joins the main window.
+            Assert.Null(Player(loMenu))
+            Programma.Premi("Down", "Return")
+            Assert.NotNull(Player(loMenu))
+            Assert.Equal("ricercarisultatiyoutube", Programma.MenuCorrente(loMenu).Tag)
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RicercheRecentiDallaPiuVecchiaLaPiuVecchiaEsceERipetute()
+        ' A full list: thirty searches, "vecchia" the oldest.
+        Esegui("Delete From YOUTUBERICERCHERECENTI")
+        Esegui(Enumerable.Range(1, 30).Select(Function(liI) "Insert Into YOUTUBERICERCHERECENTI ( CHIAVERICERCA, DATARICERCA) values ('" &
+                                                  If(liI = 1, "vecchia", If(liI = 2, "gatto", "parola" & liI)) & "'," & Data(liI) & ")").ToArray())
+        Dim loMenu = ApriVideo()
+        Try
+            Cerca(loMenu, "mare")
+            Programma.Premi("Escape", "Down", "Down", "Down", "Down", "Return")
+            Assert.Equal("ricercheinyoutuberecenti", Programma.MenuCorrente(loMenu).Tag)
+            Dim lasAttese = {"gatto"}.Concat(Enumerable.Range(3, 28).Select(Function(liI) "parola" & liI)).Concat({"mare"}).ToArray()
+            Assert.Equal(lasAttese, Titoli(loMenu))
+            Assert.Equal(29, Programma.MenuCorrente(loMenu).SelectedIndex)
+
+            ' From the newest, Down goes round to "gatto": chosen, it is searched again and becomes the newest.
+            Programma.Premi("Down", "Return")
+            Assert.Equal("ricercarisultatiyoutube", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Equal({"Il gatto che suona il pianoforte"}, Titoli(loMenu))
+            Programma.Premi("Escape")
+            Assert.Equal("ricercheinyoutuberecenti", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Equal(30, Dati("Select CHIAVERICERCA From YOUTUBERICERCHERECENTI").Length)
+            Assert.DoesNotContain("gatto", Titoli(loMenu).Take(28))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IndirizzoScrittoAvviaIlVideoEUnoSbagliatoAvvisa()
+        Esegui("Delete From YOUTUBEPREFERITI")
+        Dim loMenu = ApriVideo()
+        Try
+            Programma.Premi("Down", "Return", "=www.youtube.com/video", "Return sleep 4")
+            Riattiva(loMenu)
+            Assert.Null(Player(loMenu))
+            Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
+
+            ' The id is the address's last eleven characters.
+            Programma.Premi("Return", "=https://www.youtube.com/watch?v=kQ3vR8mZt2A", "Return")
+            Riattiva(loMenu)
+            Assert.NotNull(Player(loMenu))
+            Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
+            ApriAscolto(loMenu)
+            Programma.Premi("Up", "Up", "Up", "Up", "Return sleep 3")
+            Assert.Equal("kQ3vR8mZt2A", Dati("Select IDVIDEO From YOUTUBEPREFERITI").Single())
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PreferitiAggiuntiUnaVoltaEdElencati()
+        Esegui("Delete From YOUTUBEPREFERITI")
+        Dim loMenu = ApriVideo()
+        Try
+            Cerca(loMenu, "quattro stagioni")
+            Programma.Premi("Return")
+            ApriAscolto(loMenu)
+            Programma.Premi("Up", "Up", "Up", "Up", "Return sleep 3")
+            Riattiva(loMenu)
+            Programma.Premi("Return sleep 3")
+            Riattiva(loMenu)
+            Assert.Equal({"Pz4dH9sKq1F||3723"}, Dati("Select IDVIDEO, TITOLO, DURATA From YOUTUBEPREFERITI"))
+
+            Programma.Premi("Escape", "Escape", "Down", "Down", "Return")
+            Assert.Equal("videoyoutubepreferiti", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Equal({"videoyoutubepreferiti|#link#|Pz4dH9sKq1F|#secondi#|3723"}, Voci(loMenu))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RecentiDalPiuVecchioAggiornatiELimitatiATrenta()
+        Esegui("Delete From YOUTUBERECENTI")
+        Esegui(Enumerable.Range(1, 30).Select(Function(liI) "Insert Into YOUTUBERECENTI ( IDVIDEO, TITOLO, DURATA, DATAASCOLTO) values ('video" & liI.ToString("000000") &
+                                                  "','Video " & liI & "'," & (60 + liI) & "," & Data(liI) & ")").ToArray())
+        Dim loMenu = ApriVideo()
+        Try
+            Programma.Premi("Down", "Down", "Down", "Return")
+            Assert.Equal("videoyoutuberecenti", Programma.MenuCorrente(loMenu).Tag)
+            Assert.Equal(Enumerable.Range(1, 30).Select(Function(liI) "Video " & liI), Titoli(loMenu))
+            Assert.Equal(29, Programma.MenuCorrente(loMenu).SelectedIndex)
+
+            ' Chosen again, a recent video starts and becomes the newest.
+            Programma.Premi("Up", "Return")
+            Assert.NotNull(Player(loMenu))
+            Assert.Equal("Video 29", Titoli(loMenu).Last())
+            Assert.Equal(30, Titoli(loMenu).Length)
+
+            ' A new video listened to: the player page's tick records it (YoutubeRecentiAggiorna) once it
+            ' plays; with no page here the test calls it as the tick does. The oldest goes.
+            Programma.Premi("Escape")
+            Cerca(loMenu, "balene")
+            Programma.Premi("Return")
+            GetType(MivaTro.MenuPrincipale).GetMethod("YoutubeRecentiAggiorna", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(loMenu, Nothing)
+            Dim lasId = Dati("Select IDVIDEO From YOUTUBERECENTI")
+            Assert.Equal(30, lasId.Length)
+            Assert.Contains("Gv8kU2yDp6P", lasId)
+            Assert.DoesNotContain("video000001", lasId)
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ListaAscoltataPoiEliminataConISuoiVideo()
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Insert Into YOUTUBELISTE ( NOMELISTA) values ('Viaggio')")
+            For Each lsVideo In {"'Rj5sM1tQa4N','Lezione di chitarra',487,1", "'Gv8kU2yDp6P','Documentario sul mare',1540,2"}
+                Esegui("Insert Into YOUTUBELISTEVIDEO ( IDLISTA, IDVIDEO, TITOLO, DURATA, NRORDINE) Select INDICE," & lsVideo & " From YOUTUBELISTE")
+            Next
+            Programma.Premi("Down", "Down", "Down", "Down", "Down", "Return")
+            Assert.Equal({"Viaggio"}, Titoli(loMenu))
+            Programma.Premi("Return", "Return")
+            Assert.Equal("youtubelisteelenco", Programma.MenuCorrente(loMenu).Tag)
+            ' The whole list is chosen in its order, and the first video starts.
+            Assert.Equal({"videoyoutubelista|#link#|Rj5sM1tQa4N|#secondi#|487", "videoyoutubelista|#link#|Gv8kU2yDp6P|#secondi#|1540"},
+                         loMenu.moForm(loMenu.miIndiceFormCorrente).TGVociMenuSelezionate)
+            Assert.NotNull(Player(loMenu))
+
+            Programma.Premi("Down", "Down", "Return", "Up", "Return", "Return sleep 4")
+            Riattiva(loMenu)
+            Assert.Empty(Dati("Select NOMELISTA From YOUTUBELISTE"))
+            Assert.Empty(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+End Class
