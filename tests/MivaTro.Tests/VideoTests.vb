@@ -257,4 +257,27 @@ Public Class VideoTests
             loMenu.Dispose()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ListaCreataDalVideoAscoltatoSenzaDoppioni()
+        ' The program makes the list tables when it starts.
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
+            Cerca(loMenu, "chitarra")
+            Programma.Premi("Return")
+            ApriAscolto(loMenu)
+            ' With no list yet, a form asks the new list's name. The menu keeps its last item: Home first.
+            Programma.Premi("Home", "Up", "Up", "Up", "Return sleep 4", "=Musica", "Return sleep 3")
+            Riattiva(loMenu)
+            Assert.Equal({"Musica"}, Dati("Select NOMELISTA From YOUTUBELISTE"))
+            Assert.Equal({"kQ3vR8mZt2A|252|1"}, Dati("Select IDVIDEO, DURATA, NRORDINE From YOUTUBELISTEVIDEO"))
+            ' Again, into the existing list: the video already there is refused.
+            Programma.Premi("Return sleep 2", "Return sleep 2", "Return sleep 4")
+            Riattiva(loMenu)
+            Assert.Single(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
 End Class
