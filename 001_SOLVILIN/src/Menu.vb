@@ -10,7 +10,7 @@ Public Class Menu
     ''' Ids of the top menu's items, in item order.
     ''' </summary>
     Public TGVociMenu() As String
-    Public TGVociMenuSelezionate() As String
+    Public TGVociMenuSelezionate() As String = {}
     Private TGDettagliMenu() As String
     ''' <summary>
     ''' One details array per open menu, indexed like TGMenu.

@@ -3,30 +3,16 @@
 Public Class LicenzaTests
     Implements IClassFixture(Of CartellaProgramma)
 
+    Private ReadOnly msCartella As String
+
     Public Sub New(poCartella As CartellaProgramma)
         Web.ServerWeb.Registra()
+        msCartella = poCartella.Cartella
     End Sub
 
-    ' The texts of the message boxes shown while the keys are pressed, one per box, in order
-    ' (a timer reads them: its ticks run in the dialogs' own message loops too).
+    ' The texts of the message boxes shown while the keys are pressed, one per box, in order.
     Private Function Messaggi(ParamArray pasTasti() As String) As List(Of String)
-        Dim loVisti As New List(Of Form), loTesti As New List(Of String)
-        Dim loTimer As New Timer With {.Interval = 100}
-        AddHandler loTimer.Tick, Sub()
-                                     For Each loForm In Application.OpenForms.OfType(Of SOLVILIN.MessageBox)().ToList()
-                                         If Not loVisti.Contains(loForm) Then
-                                             loVisti.Add(loForm)
-                                             loTesti.Add(loForm.Controls.OfType(Of TextBox)().First().Text)
-                                         End If
-                                     Next
-                                 End Sub
-        loTimer.Start()
-        Try
-            Programma.Premi(pasTasti)
-        Finally
-            loTimer.Dispose()
-        End Try
-        Return loTesti
+        Return Programma.Premi(pasTasti).OfType(Of SOLVILIN.MessageBox).Select(Function(loBox) loBox.Controls.OfType(Of TextBox)().First().Text).ToList()
     End Function
 
     Private Function Testo(psVoce As String) As String
@@ -39,16 +25,41 @@ Public Class LicenzaTests
         Dim loMenu = Programma.Avvia()
         Try
             Assert.False(loMenu.UtenteAbilitato())
-            ' internet, Yes (go on), Yes (I have an identifier), identifier and password: refused;
-            ' asked again: Yes, an empty identifier (refused by the form), Esc: asked again; Cancel, No.
-            Dim loTesti = Messaggi("Return", "sleep 2", "Return", "sleep 2", "Return", "sleep 3", "=mario", "Return", "=segreta", "Return",
-                                   "sleep 12", "Return", "sleep 3", "Return", "Return", "sleep 8", "Escape", "sleep 3", "Escape", "sleep 2", "Escape")
+            ' internet, Yes (go on), Yes (I have an identifier), identifier and password: refused (the
+            ' box closes itself); asked again: Yes, an empty identifier (refused by the form, whose box
+            ' closes itself), Esc: asked again; Cancel, No. "?" waits for each box or form.
+            Dim loTesti = Messaggi("Return", "?", "Return", "?", "Return", "?", "=mario", "Return", "=segreta", "Return", "?",
+                                   "?", "Return", "?", "Tab", "Tab", "?", ".", "Escape", "?", "Escape", "?", "Escape")
             Assert.Equal({Testo("operazionenonconsentita"), Testo("seigiainpossessodiunidentificativo"), Testo("utentenonvalidonomivatro"),
                           Testo("seigiainpossessodiunidentificativo")}, loTesti.Take(4))
             Assert.StartsWith(Trim(Testo("ilcampo")) & " " & Trim(Testo("identificativo")) & ".", loTesti(4))
             Assert.Equal({Testo("seigiainpossessodiunidentificativo"), Testo("operazionenonconsentita")}, loTesti.Skip(5))
             Assert.Equal("principale", Programma.MenuCorrente(loMenu).Tag)
             Assert.False(loMenu.UtenteAbilitato())
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RegistrazioneRifiutataEPasswordVuotaRichiesta()
+        Dim loMenu = Programma.Avvia()
+        Try
+            ' internet, Yes, No (no identifier yet): the form, filled but for the password, which it asks
+            ' for; then the password again, and the refused registration.
+            Dim loTesti = Messaggi("Return", "?", "Return", "?", "Down", "Return", "?", "Tab", "=Rossi", "Tab", "=Mario", "Tab",
+                                   "=RSSMRA80A01H501U", "Tab", "=1", "Tab", "=01", "Tab", "=1980", "Tab", "=Roma", "Tab", "=Italia", "Tab",
+                                   "=Roma", "Tab", "=RM", "Tab", "=00100", "Tab", "=Via Roma 1", "Tab", "=mario@example.org", "Tab",
+                                   "Tab", "Tab", "Tab", "=mrossi", "Tab", "Tab", "?", ".", "=segreta", "Tab", "?", "=segreta", "Return", "?", ".")
+            Assert.Equal({Testo("operazionenonconsentita"), Testo("seigiainpossessodiunidentificativo")}, loTesti.Take(2))
+            Assert.StartsWith(Trim(Testo("ilcampo")) & " " & Trim(Testo("password")) & ".", loTesti(2))
+            Assert.Equal(Testo("trasmissioneschedanonriuscita"), loTesti.Last())
+            Assert.Equal("principale", Programma.MenuCorrente(loMenu).Tag)
+            Assert.False(loMenu.UtenteAbilitato())
+            Dim loDb As New SOLVILIN.DataBase
+            loDb.ApriConnessione(msCartella & "\DataBase\Impostazioni.mdb")
+            Assert.Equal(0, loDb.Query("Select VERIFICATO From ABILITAZIONE", "Abilitazione").Tables("Abilitazione").Rows.Count)
+            loDb.ChiudiConnessione()
         Finally
             loMenu.Dispose()
         End Try

@@ -33,6 +33,10 @@ End Class
 ''' </summary>
 Public Module Programma
     Public Function Avvia() As MivaTro.MenuPrincipale
+        ' The program's start (Application.Run) gives its thread the WinForms synchronization context, so
+        ' WebClient's completion events come back to that thread; under xunit's own context they would run
+        ' on a pool thread and call the X server from there.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim loMenu As New MivaTro.MenuPrincipale
         loMenu.Show()
         Attendi(1000)
@@ -41,25 +45,82 @@ Public Module Programma
 
     ''' <summary>
     ''' Presses keys as a user does, through the X server (xdotool): each item is a key name ("Down",
-    ''' "Return", "shift+Tab") or, after "=", text to type. A thread presses them while this thread handles
-    ''' the program's messages, so keys also reach a modal dialog that an earlier key opened.
+    ''' "Return", "shift+Tab") or, after "=", text to type; "?" waits until the next dialog (a form shown
+    ''' modally) is up and read out, "." until it has closed. A thread presses them while this thread
+    ''' handles the program's messages, so keys also reach a modal dialog that an earlier key opened.
+    ''' Returns the dialogs shown meanwhile, in order.
     ''' </summary>
-    Public Sub Premi(ParamArray pasTasti() As String)
-        Dim lbFatto As Boolean
+    Public Function Premi(ParamArray pasTasti() As String) As List(Of Form)
+        Dim lbFatto, lbUscito As Boolean
+        Dim loDialoghi As New Dialoghi
+        Application.AddMessageFilter(loDialoghi)
         Dim loTastiera As New Threading.Thread(Sub()
+                                                   Dim liAttesi, liLivello As Integer
                                                    For Each lsTasto In pasTasti
-                                                       Dim lsArgomenti = If(lsTasto.StartsWith("="), "type --delay 40 """ & lsTasto.Substring(1) & """", "key " & lsTasto)
-                                                       Process.Start("xdotool", lsArgomenti).WaitForExit()
+                                                       Dim loTempo = Stopwatch.StartNew()
+                                                       If lsTasto = "?" Then
+                                                           liAttesi += 1
+                                                           Do Until loDialoghi.Livelli.Count >= liAttesi OrElse loTempo.ElapsedMilliseconds > 30000
+                                                               Threading.Thread.Sleep(50)
+                                                           Loop
+                                                           If loDialoghi.Livelli.Count >= liAttesi Then liLivello = loDialoghi.Livelli.ElementAt(liAttesi - 1)
+                                                           ' Then until it has been read out: no voice (espeak-ng) for half a second.
+                                                           Dim loSilenzio = Stopwatch.StartNew()
+                                                           Do Until loSilenzio.ElapsedMilliseconds > 500 OrElse loTempo.ElapsedMilliseconds > 60000
+                                                               If Process.GetProcessesByName("espeak-ng").Length > 0 Then loSilenzio.Restart()
+                                                               Threading.Thread.Sleep(50)
+                                                           Loop
+                                                       ElseIf lsTasto = "." Then
+                                                           Do Until Threading.Volatile.Read(loDialoghi.Aperti) < liLivello OrElse loTempo.ElapsedMilliseconds > 30000
+                                                               Threading.Thread.Sleep(50)
+                                                           Loop
+                                                       Else
+                                                           Dim lsArgomenti = If(lsTasto.StartsWith("="), "type --delay 40 """ & lsTasto.Substring(1) & """", "key " & lsTasto)
+                                                           Process.Start("xdotool", lsArgomenti).WaitForExit()
+                                                       End If
                                                        Threading.Thread.Sleep(400)
                                                    Next
                                                    lbFatto = True
+                                                   ' A dialog still open 30 s after the last key keeps this thread's loop
+                                                   ' from returning: Esc closes it, so the test fails instead of waiting.
+                                                   Dim loAttesa = Stopwatch.StartNew()
+                                                   Do Until lbUscito
+                                                       Threading.Thread.Sleep(100)
+                                                       If loAttesa.ElapsedMilliseconds > 30000 Then Process.Start("xdotool", "key Escape").WaitForExit() : loAttesa.Restart()
+                                                   Loop
                                                End Sub)
         loTastiera.Start()
         Do Until lbFatto
             Attendi(20)
         Loop
+        lbUscito = True
         Attendi(300)
-    End Sub
+        Application.RemoveMessageFilter(loDialoghi)
+        Return loDialoghi.Visti
+    End Function
+
+    ''' <summary>
+    ''' Sees each message the program's loops handle, the dialogs' own loops too: a dialog is noted at its
+    ''' first message, even one that closes itself at once, with how many dialogs were then open.
+    ''' </summary>
+    Private Class Dialoghi
+        Implements IMessageFilter
+        Public ReadOnly Visti As New List(Of Form)
+        Public ReadOnly Livelli As New Concurrent.ConcurrentQueue(Of Integer)
+        Public Aperti As Integer
+        Private ReadOnly moGiaAperti As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+
+        Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
+            Dim liAperti = Application.OpenForms.Cast(Of Form).Count(Function(loAperto) loAperto.Modal AndAlso loAperto.Visible)
+            Threading.Volatile.Write(Aperti, liAperti)
+            Dim loForm = Control.FromHandle(m.HWnd)?.FindForm()
+            If loForm IsNot Nothing AndAlso loForm.Modal AndAlso Not moGiaAperti.Contains(loForm) AndAlso Not Visti.Contains(loForm) Then
+                Visti.Add(loForm)
+                Livelli.Enqueue(Application.OpenForms.Cast(Of Form).Count(Function(loAltro) loAltro IsNot loForm AndAlso loAltro.Modal AndAlso loAltro.Visible) + 1)
+            End If
+            Return False
+        End Function
+    End Class
 
     Public Sub Attendi(piMillisecondi As Integer)
         Dim loTempo = Stopwatch.StartNew()

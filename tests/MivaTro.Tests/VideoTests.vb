@@ -97,6 +97,28 @@ Public Class VideoTests
         Return poMenu.Controls.OfType(Of WebBrowser).SingleOrDefault()
     End Function
 
+    ' Three videos as a list keeps them: id, title, duration.
+    Private Shared ReadOnly masVideo As String() = {"'Rj5sM1tQa4N','Lezione di chitarra',487", "'Gv8kU2yDp6P','Documentario sul mare',1540",
+                                                    "'Pz4dH9sKq1F','Le quattro stagioni',3723"}
+
+    ''' <summary>A list with its videos in order, as the program stores one.</summary>
+    Private Sub Lista(psNome As String, ParamArray pasVideo() As String)
+        Esegui("Insert Into YOUTUBELISTE ( NOMELISTA) values ('" & psNome & "')")
+        For liI = 0 To UBound(pasVideo)
+            Esegui("Insert Into YOUTUBELISTEVIDEO ( IDLISTA, IDVIDEO, TITOLO, DURATA, NRORDINE) Select INDICE," & pasVideo(liI) & "," & (liI + 1) &
+                   " From YOUTUBELISTE Where NOMELISTA='" & psNome & "'")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' From the video menu: Liste, the list at that place, and its management menu. Each menu opens on the
+    ''' item it was left on: Home first.
+    ''' </summary>
+    Private Shared Function Gestione(piLista As Integer) As String()
+        Return {"Home", "Down", "Down", "Down", "Down", "Down", "Return", "Home"}.Concat(Enumerable.Repeat("Down", piLista)).Concat(
+               {"Return", "Home", "Down", "Down", "Return", "Home"}).ToArray()
+    End Function
+
     <Fact>
     Public Sub RicercaElencaITitoliConLaDurataESiSalva()
         Esegui("Delete From YOUTUBERICERCHERECENTI")
@@ -236,20 +258,18 @@ Public Class VideoTests
     Public Sub ListaAscoltataPoiEliminataConISuoiVideo()
         Dim loMenu = ApriVideo()
         Try
-            Esegui("Delete From YOUTUBELISTE", "Insert Into YOUTUBELISTE ( NOMELISTA) values ('Viaggio')")
-            For Each lsVideo In {"'Rj5sM1tQa4N','Lezione di chitarra',487,1", "'Gv8kU2yDp6P','Documentario sul mare',1540,2"}
-                Esegui("Insert Into YOUTUBELISTEVIDEO ( IDLISTA, IDVIDEO, TITOLO, DURATA, NRORDINE) Select INDICE," & lsVideo & " From YOUTUBELISTE")
-            Next
-            Programma.Premi("Down", "Down", "Down", "Down", "Down", "Return")
+            Esegui("Delete From YOUTUBELISTE")
+            Lista("Viaggio", masVideo.Take(2).ToArray())
+            Programma.Premi("Home", "Down", "Down", "Down", "Down", "Down", "Return")
             Assert.Equal({"Viaggio"}, Titoli(loMenu))
-            Programma.Premi("Return", "Return")
+            Programma.Premi("Return", "Home", "Return")
             Assert.Equal("youtubelisteelenco", Programma.MenuCorrente(loMenu).Tag)
             ' The whole list is chosen in its order, and the first video starts.
             Assert.Equal({"videoyoutubelista|#link#|Rj5sM1tQa4N|#secondi#|487", "videoyoutubelista|#link#|Gv8kU2yDp6P|#secondi#|1540"},
                          loMenu.moForm(loMenu.miIndiceFormCorrente).TGVociMenuSelezionate)
             Assert.NotNull(Player(loMenu))
 
-            Programma.Premi("Down", "Down", "Return", "Up", "Return", "Return sleep 4")
+            Programma.Premi("Down", "Down", "Return", "End", "Return", "Return sleep 4")
             Riattiva(loMenu)
             Assert.Empty(Dati("Select NOMELISTA From YOUTUBELISTE"))
             Assert.Empty(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
@@ -276,6 +296,83 @@ Public Class VideoTests
             Programma.Premi("Return sleep 2", "Return sleep 2", "Return sleep 4")
             Riattiva(loMenu)
             Assert.Single(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ListaRiordinataESalvata()
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
+            Lista("Viaggio", masVideo)
+            ' Ordering: the first video, "to the end" (it changes place with the last); Esc, Yes: saved.
+            Programma.Premi(Gestione(0).Concat({"Return", "?", "Return", "?", "Down", "Return", "?", "Escape", "?", "Return", "?", "."}).ToArray())
+            Assert.Equal({"Pz4dH9sKq1F|0", "Gv8kU2yDp6P|1", "Rj5sM1tQa4N|2"}, Dati("Select IDVIDEO, NRORDINE From YOUTUBELISTEVIDEO Order By NRORDINE"))
+            Assert.Equal("gestionelista", Programma.MenuCorrente(loMenu).Tag)
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ListaRinominataMaNonColNomeDiUnAltra()
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
+            Lista("Musica", masVideo(0))
+            Lista("Viaggio", masVideo(1))
+            ' Viaggio, the second list: renamed Musica, refused and asked again; then Mare.
+            Dim loDialoghi = Programma.Premi(Gestione(1).Concat({"Down", "Return", "?", "=Musica", "Return", "?", ".", "?", "=Mare", "Return"}).ToArray())
+            Assert.Equal(3, loDialoghi.Count)
+            Assert.Equal({"Mare", "Musica"}, Dati("Select NOMELISTA From YOUTUBELISTE Order By NOMELISTA"))
+            Assert.Equal({"Musica|Rj5sM1tQa4N", "Mare|Gv8kU2yDp6P"}, Dati("Select NOMELISTA, IDVIDEO From YOUTUBELISTE, YOUTUBELISTEVIDEO Where YOUTUBELISTE.INDICE=IDLISTA Order By IDVIDEO Desc"))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VideoSpuntatiTolti()
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
+            Lista("Viaggio", masVideo)
+            ' Removal: the first and the last checked with the space bar, Enter, Yes.
+            Programma.Premi(Gestione(0).Concat({"Down", "Down", "Return", "Home", "space", "Down", "Down", "space", "Return", "?", "Return", "?", "."}).ToArray())
+            Assert.Equal({"Gv8kU2yDp6P"}, Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
+            Assert.Equal({"Documentario sul mare"}, Titoli(loMenu))
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub VideoSpuntatiAscoltatiInOrdineCasualeEConRipetizione()
+        Dim loMenu = ApriVideo()
+        Try
+            Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
+            Lista("Viaggio", masVideo)
+            Dim loStringhe As New SOLVILIN.Stringhe
+            ' Shuffle on, repetition on: each says so, and its item now offers to turn it off.
+            Programma.Premi("Home", "Down", "Down", "Down", "Down", "Down", "Down", "Down", "Return", "?", ".")
+            Riattiva(loMenu)
+            Programma.Premi("Up", "Return", "?", ".")
+            Riattiva(loMenu)
+            Assert.Equal({Trim(loStringhe.Traduzioni("ripetizionedisattivazione")), Trim(loStringhe.Traduzioni("casualitadisattivazione"))},
+                         Titoli(loMenu).Skip(6).Select(Function(lsVoce) Trim(loStringhe.EliminaAccenti(lsVoce))))
+            ' Listening to the checked videos: the first and the last, in an order of chance; the first starts.
+            Programma.Premi("Up", "Return", "Home", "Return", "Home", "Down", "Return", "Home", "space", "Down", "Down", "space", "Return")
+            Dim lasScelti = {"youtubelista|#link#|Rj5sM1tQa4N|#secondi#|487", "youtubelista|#link#|Pz4dH9sKq1F|#secondi#|3723"}
+            Dim loForm = loMenu.moForm(loMenu.miIndiceFormCorrente)
+            Assert.Equal(lasScelti.OrderBy(Function(lsVoce) lsVoce), loForm.TGVociMenuSelezionate.OrderBy(Function(lsVoce) lsVoce))
+            Assert.NotNull(Player(loMenu))
+            ' Shuffle off: the checked videos are back in the list's order.
+            Riattiva(loMenu)
+            Programma.Premi("Escape", "Escape", "Escape", "Down", "Down", "Return", "?", ".")
+            Riattiva(loMenu)
+            Assert.Equal(lasScelti, loForm.TGVociMenuSelezionate)
         Finally
             loMenu.Dispose()
         End Try
