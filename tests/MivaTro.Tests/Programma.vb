@@ -32,11 +32,16 @@ End Class
 ''' focused window.
 ''' </summary>
 Public Module Programma
+    Private ReadOnly moContesti As New List(Of WindowsFormsSynchronizationContext)
+
     Public Function Avvia() As MivaTro.MenuPrincipale
         ' The program's start (Application.Run) gives its thread the WinForms synchronization context, so
         ' WebClient's completion events come back to that thread; under xunit's own context they would run
         ' on a pool thread and call the X server from there.
-        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ' Each is kept: a context left to the finalizer would destroy its window from the finalizer's thread.
+        Dim loContesto As New WindowsFormsSynchronizationContext
+        moContesti.Add(loContesto)
+        Threading.SynchronizationContext.SetSynchronizationContext(loContesto)
         Dim loMenu As New MivaTro.MenuPrincipale
         loMenu.Show()
         Attendi(1000)
@@ -67,7 +72,7 @@ Public Module Programma
                                                            ' Then until it has been read out: no voice (espeak-ng) for half a second.
                                                            Dim loSilenzio = Stopwatch.StartNew()
                                                            Do Until loSilenzio.ElapsedMilliseconds > 500 OrElse loTempo.ElapsedMilliseconds > 60000
-                                                               If Process.GetProcessesByName("espeak-ng").Length > 0 Then loSilenzio.Restart()
+                                                               If Voce() Then loSilenzio.Restart()
                                                                Threading.Thread.Sleep(50)
                                                            Loop
                                                        ElseIf lsTasto = "." Then
@@ -76,7 +81,9 @@ Public Module Programma
                                                            Loop
                                                        Else
                                                            Dim lsArgomenti = If(lsTasto.StartsWith("="), "type --delay 40 """ & lsTasto.Substring(1) & """", "key " & lsTasto)
-                                                           Process.Start("xdotool", lsArgomenti).WaitForExit()
+                                                           Using loXdotool = Process.Start("xdotool", lsArgomenti)
+                                                               loXdotool.WaitForExit()
+                                                           End Using
                                                        End If
                                                        Threading.Thread.Sleep(400)
                                                    Next
@@ -121,6 +128,19 @@ Public Module Programma
             Return False
         End Function
     End Class
+
+    ''' <summary>Whether an espeak-ng process (the speech stand-in's voice) runs, read from /proc.</summary>
+    Private Function Voce() As Boolean
+        For Each lsCartella In Directory.GetDirectories("/proc")
+            Try
+                If File.ReadAllText(Path.Combine(lsCartella, "comm")).Trim() = "espeak-ng" Then Return True
+            Catch ex As IOException
+                ' The process has just ended.
+            Catch ex As UnauthorizedAccessException
+            End Try
+        Next
+        Return False
+    End Function
 
     Public Sub Attendi(piMillisecondi As Integer)
         Dim loTempo = Stopwatch.StartNew()

@@ -370,7 +370,10 @@ Public Class VideoTests
             Assert.NotNull(Player(loMenu))
             ' Shuffle off: the checked videos are back in the list's order.
             Riattiva(loMenu)
-            Programma.Premi("Escape", "Escape", "Escape", "Down", "Down", "Return", "?", ".")
+            Programma.Premi("Escape", "Escape", "Escape")
+            Riattiva(loMenu)
+            Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
+            Programma.Premi("End", "Return", "?", ".")
             Riattiva(loMenu)
             Assert.Equal(lasScelti, loForm.TGVociMenuSelezionate)
         Finally
