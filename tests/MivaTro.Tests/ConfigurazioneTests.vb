@@ -42,7 +42,7 @@ Public Class ConfigurazioneTests
                                                    Loop
                                                    Threading.Thread.Sleep(800)
                                                    For Each lsTasto In pasRisposta
-                                                       Process.Start("xdotool", "key " & lsTasto).WaitForExit()
+                                                       Programma.PremiTasto(lsTasto)
                                                        Threading.Thread.Sleep(400)
                                                    Next
                                                End Sub)

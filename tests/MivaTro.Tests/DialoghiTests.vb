@@ -24,9 +24,7 @@ Public Class DialoghiTests
                                                            If Not poDialogo.IsDisposed Then poDialogo.Invoke(loTasto)
                                                            Continue For
                                                        End If
-                                                       Dim lsTasto As String = loTasto
-                                                       Dim lsArgomenti = If(lsTasto.StartsWith("="), "type --delay 40 """ & lsTasto.Substring(1) & """", "key " & lsTasto)
-                                                       Process.Start("xdotool", lsArgomenti).WaitForExit()
+                                                       Programma.PremiTasto(loTasto)
                                                        Threading.Thread.Sleep(400)
                                                    Next
                                                End Sub)

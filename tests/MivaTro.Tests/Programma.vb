@@ -80,10 +80,7 @@ Public Module Programma
                                                                Threading.Thread.Sleep(50)
                                                            Loop
                                                        Else
-                                                           Dim lsArgomenti = If(lsTasto.StartsWith("="), "type --delay 40 """ & lsTasto.Substring(1) & """", "key " & lsTasto)
-                                                           Using loXdotool = Process.Start("xdotool", lsArgomenti)
-                                                               loXdotool.WaitForExit()
-                                                           End Using
+                                                           PremiTasto(lsTasto)
                                                        End If
                                                        Threading.Thread.Sleep(400)
                                                    Next
@@ -93,7 +90,7 @@ Public Module Programma
                                                    Dim loAttesa = Stopwatch.StartNew()
                                                    Do Until lbUscito
                                                        Threading.Thread.Sleep(100)
-                                                       If loAttesa.ElapsedMilliseconds > 30000 Then Process.Start("xdotool", "key Escape").WaitForExit() : loAttesa.Restart()
+                                                       If loAttesa.ElapsedMilliseconds > 30000 Then PremiTasto("Escape") : loAttesa.Restart()
                                                    Loop
                                                End Sub)
         loTastiera.Start()
@@ -105,6 +102,14 @@ Public Module Programma
         Application.RemoveMessageFilter(loDialoghi)
         Return loDialoghi.Visti
     End Function
+
+    ''' <summary>One key item as Premi takes it ("Down", or "=text" to type), pressed through xdotool.</summary>
+    Public Sub PremiTasto(psTasto As String)
+        Dim lsArgomenti = If(psTasto.StartsWith("="), "type --delay 40 """ & psTasto.Substring(1) & """", "key " & psTasto)
+        Using loXdotool = Process.Start("xdotool", lsArgomenti)
+            loXdotool.WaitForExit()
+        End Using
+    End Sub
 
     ''' <summary>
     ''' Sees each message the program's loops handle, the dialogs' own loops too: a dialog is noted at its
