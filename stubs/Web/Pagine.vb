@@ -46,7 +46,7 @@ Friend Module Pagine
         If lasParti.Length < 2 OrElse lasParti(0) <> "MivaTro" OrElse Array.IndexOf(lasParti, "..") >= 0 OrElse Array.IndexOf(lasParti, "") >= 0 Then Return Nothing
         Dim lsFile As String = Path.Combine(ServerWeb.CartellaPubblicata, String.Join(Path.DirectorySeparatorChar, lasParti))
         If Not File.Exists(lsFile) AndAlso lasParti.Length = 2 AndAlso lasParti(1) = "MivaTro.exe" Then
-            lsFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MivaTro.exe")
+            lsFile = Path.Combine(ServerWeb.CartellaProgramma, "MivaTro.exe")
         End If
         If File.Exists(lsFile) Then Return New RispostaWeb(poUri, File.ReadAllBytes(lsFile), File.GetLastWriteTime(lsFile))
         If lasParti.Length = 3 AndAlso lasParti(1) = "DataBase" AndAlso lasParti(2).EndsWith(".zip") Then
@@ -59,7 +59,7 @@ Friend Module Pagine
     ' or beside the program), and dated as its script.
     Private Function DataBaseZip(poUri As Uri, psNome As String) As RispostaWeb
         Dim lsScript As String = Path.Combine(ServerWeb.CartellaPubblicata, "MivaTro", "DataBase", psNome & ".sql")
-        If Not File.Exists(lsScript) Then lsScript = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DataBase", psNome & ".sql")
+        If Not File.Exists(lsScript) Then lsScript = Path.Combine(ServerWeb.CartellaProgramma, "DataBase", psNome & ".sql")
         If Not File.Exists(lsScript) Then Return Nothing
         Dim lsLavoro As String = Path.Combine(Path.GetTempPath(), "ServerWeb-" & Guid.NewGuid().ToString("N"))
         Dim lsDataBase As String = Path.Combine(lsLavoro, "DataBase")

@@ -13,9 +13,12 @@ Public Class ServerWeb
         "http://www.tgaggiornamenti.example/", "http://www.aggiornamenti.example/", "http://www.aids-updates.example/",
         "https://www.youtube.com/results"}
 
+    ''' <summary>The program's folder: the stand-in is built beside it.</summary>
+    Friend Shared ReadOnly Property CartellaProgramma As String = Path.GetDirectoryName(GetType(ServerWeb).Assembly.Location)
+
     ''' <summary>Folder of the files the update server publishes (its "MivaTro" subfolder mirrors the site).</summary>
     Public Shared ReadOnly Property CartellaPubblicata As String =
-        Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "published")
+        Path.Combine(CartellaProgramma, "published")
 
     ''' <summary>Registers the stand-in for all the addresses; call it before the program's own start.</summary>
     Public Shared Sub Registra()

@@ -15,7 +15,7 @@ Public Class CartellaProgramma
     Private Shared Function mono_runtime_set_main_args(argc As Integer, argv As String()) As Integer
     End Function
 
-    Public ReadOnly Cartella As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c)
+    Public ReadOnly Cartella As String = Path.GetDirectoryName(GetType(CartellaProgramma).Assembly.Location)
 
     Public Sub New()
         Dim lasArgs = Environment.GetCommandLineArgs()
