@@ -10,8 +10,8 @@ Public Class DialoghiTests
 
     ''' <summary>
     ''' Chiama blocks in ShowDialog, so a thread starts first and, once the dialog is on screen, presses
-    ''' the keys as Programma.Premi does ("Down", "=text"); an Action among them runs on the dialog's
-    ''' thread at that point (to look at the dialog while it is open). Chiama then runs here.
+    ''' the keys as Programma.Premi does ("Down", "=text"), each once the voice is silent; an Action among
+    ''' them runs on the dialog's thread at that point (to look at the dialog while it is open). Chiama then runs here.
     ''' </summary>
     Private Function Durante(Of T)(poDialogo As System.Windows.Forms.Form, poChiama As Func(Of T), ParamArray paoTasti() As Object) As T
         Dim loTastiera As New Threading.Thread(Sub()
@@ -20,6 +20,7 @@ Public Class DialoghiTests
                                                    Loop
                                                    Threading.Thread.Sleep(800)
                                                    For Each loTasto In paoTasti
+                                                       Programma.AttendiSilenzio()
                                                        If TypeOf loTasto Is Action Then
                                                            If Not poDialogo.IsDisposed Then poDialogo.Invoke(loTasto)
                                                            Continue For
@@ -27,6 +28,12 @@ Public Class DialoghiTests
                                                        Programma.PremiTasto(loTasto)
                                                        Threading.Thread.Sleep(400)
                                                    Next
+                                                   ' A dialog still open 30 s after the last key: Esc, so the test fails instead of waiting.
+                                                   Dim loAttesa = Stopwatch.StartNew()
+                                                   Do While poDialogo.Visible
+                                                       Threading.Thread.Sleep(100)
+                                                       If loAttesa.ElapsedMilliseconds > 30000 Then Programma.PremiTasto("Escape") : loAttesa.Restart()
+                                                   Loop
                                                End Sub)
         loTastiera.Start()
         Dim loRisultato = poChiama()

@@ -69,12 +69,8 @@ Public Module Programma
                                                                Threading.Thread.Sleep(50)
                                                            Loop
                                                            If loDialoghi.Livelli.Count >= liAttesi Then liLivello = loDialoghi.Livelli.ElementAt(liAttesi - 1)
-                                                           ' Then until it has been read out: no voice (espeak-ng) for half a second.
-                                                           Dim loSilenzio = Stopwatch.StartNew()
-                                                           Do Until loSilenzio.ElapsedMilliseconds > 500 OrElse loTempo.ElapsedMilliseconds > 60000
-                                                               If Voce() Then loSilenzio.Restart()
-                                                               Threading.Thread.Sleep(50)
-                                                           Loop
+                                                           ' Then until it has been read out.
+                                                           AttendiSilenzio()
                                                        ElseIf lsTasto = "." Then
                                                            Do Until Threading.Volatile.Read(loDialoghi.Aperti) < liLivello OrElse loTempo.ElapsedMilliseconds > 30000
                                                                Threading.Thread.Sleep(50)
@@ -133,6 +129,16 @@ Public Module Programma
             Return False
         End Function
     End Class
+
+    ''' <summary>Waits, as a user does before the next key, until the voice has been silent for half a second (at most 30 s).</summary>
+    Public Sub AttendiSilenzio()
+        Dim loTempo = Stopwatch.StartNew()
+        Dim loSilenzio = Stopwatch.StartNew()
+        Do Until loSilenzio.ElapsedMilliseconds > 500 OrElse loTempo.ElapsedMilliseconds > 30000
+            If Voce() Then loSilenzio.Restart()
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
 
     ''' <summary>Whether an espeak-ng process (the speech stand-in's voice) runs, read from /proc.</summary>
     Private Function Voce() As Boolean
