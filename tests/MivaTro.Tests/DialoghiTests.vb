@@ -28,12 +28,7 @@ Public Class DialoghiTests
                                                        Programma.PremiTasto(loTasto)
                                                        Threading.Thread.Sleep(400)
                                                    Next
-                                                   ' A dialog still open 30 s after the last key: Esc, so the test fails instead of waiting.
-                                                   Dim loAttesa = Stopwatch.StartNew()
-                                                   Do While poDialogo.Visible
-                                                       Threading.Thread.Sleep(100)
-                                                       If loAttesa.ElapsedMilliseconds > 30000 Then Programma.PremiTasto("Escape") : loAttesa.Restart()
-                                                   Loop
+                                                   Programma.EscMentre(Function() poDialogo.Visible)
                                                End Sub)
         loTastiera.Start()
         Dim loRisultato = poChiama()

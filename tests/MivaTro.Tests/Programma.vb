@@ -81,13 +81,8 @@ Public Module Programma
                                                        Threading.Thread.Sleep(400)
                                                    Next
                                                    lbFatto = True
-                                                   ' A dialog still open 30 s after the last key keeps this thread's loop
-                                                   ' from returning: Esc closes it, so the test fails instead of waiting.
-                                                   Dim loAttesa = Stopwatch.StartNew()
-                                                   Do Until lbUscito
-                                                       Threading.Thread.Sleep(100)
-                                                       If loAttesa.ElapsedMilliseconds > 30000 Then PremiTasto("Escape") : loAttesa.Restart()
-                                                   Loop
+                                                   ' A dialog still open keeps this thread's loop from returning.
+                                                   EscMentre(Function() Not lbUscito)
                                                End Sub)
         loTastiera.Start()
         Do Until lbFatto
@@ -129,6 +124,18 @@ Public Module Programma
             Return False
         End Function
     End Class
+
+    ''' <summary>
+    ''' Waits while pbAperto holds (a dialog is still open after the last key), pressing Esc every 30 s, so
+    ''' the test fails instead of waiting for good.
+    ''' </summary>
+    Public Sub EscMentre(pbAperto As Func(Of Boolean))
+        Dim loAttesa = Stopwatch.StartNew()
+        Do While pbAperto()
+            Threading.Thread.Sleep(100)
+            If loAttesa.ElapsedMilliseconds > 30000 Then PremiTasto("Escape") : loAttesa.Restart()
+        Loop
+    End Sub
 
     ''' <summary>Waits, as a user does before the next key, until the voice has been silent for half a second (at most 30 s).</summary>
     Public Sub AttendiSilenzio()
