@@ -1,20 +1,27 @@
 ' Stand-in for Windows' user32 (ClipCursor, GetWindowRect, GetDesktopWindow, SendMessageA with
-' EM_GETLINECOUNT, GetAsyncKeyState): managed functions answering from WinForms' own state.
+' EM_GETLINECOUNT, GetAsyncKeyState): managed functions answering from WinForms' own state, and
+' from the X server's keyboard for the keys held down now.
 Imports System.Drawing
 Imports System.Windows.Forms
 Namespace User32
     Public Module NativeMethods
         Private Const WM_KEYDOWN As Integer = &H100
-        Private Const WM_KEYUP As Integer = &H101
         Private Const WM_SYSKEYDOWN As Integer = &H104
-        Private Const WM_SYSKEYUP As Integer = &H105
         Private Const EM_GETLINECOUNT As Integer = &HBA
         ' The desktop window's handle as Windows numbers it; no control has it here.
         Private Const HWND_DESKTOP As Integer = &H10010
 
+        ' The X keysyms of the keys asked for other than the modifiers.
+        Private Const XK_Tab As Integer = &HFF09
+        Private Const XK_Return As Integer = &HFF0D
+
         Private ReadOnly moLock As New Object
-        Private ReadOnly moGiu As New HashSet(Of Integer)
         Private ReadOnly moPremuti As New HashSet(Of Integer)
+        Private moDisplay As IntPtr
+
+        Private Declare Function XOpenDisplay Lib "libX11" (ByVal psNome As IntPtr) As IntPtr
+        Private Declare Function XQueryKeymap Lib "libX11" (ByVal poDisplay As IntPtr, ByVal pabTasti As Byte()) As Integer
+        Private Declare Function XKeysymToKeycode Lib "libX11" (ByVal poDisplay As IntPtr, ByVal piKeysym As IntPtr) As Byte
 
         ' The key messages are watched from the first call on: every dialog calls ClipCursor from
         ' HandleCreated before any key reaches it.
@@ -29,9 +36,7 @@ Namespace User32
                 SyncLock moLock
                     Select Case m.Msg
                         Case WM_KEYDOWN, WM_SYSKEYDOWN
-                            If moGiu.Add(liTasto) Then moPremuti.Add(liTasto)
-                        Case WM_KEYUP, WM_SYSKEYUP
-                            moGiu.Remove(liTasto)
+                            moPremuti.Add(liTasto)
                     End Select
                 End SyncLock
                 Return False
@@ -84,18 +89,29 @@ Namespace User32
             Return liRighe
         End Function
 
+        ' Whether the key with this keysym is held down on the X server's keyboard, as Windows
+        ' reads the keyboard itself: a key let go while another window had the focus is up.
+        Private Function GiuSullaTastiera(piKeysym As Integer) As Boolean
+            Dim labTasti(31) As Byte
+            If moDisplay = IntPtr.Zero Then moDisplay = XOpenDisplay(IntPtr.Zero)
+            XQueryKeymap(moDisplay, labTasti)
+            Dim liCodice = XKeysymToKeycode(moDisplay, New IntPtr(piKeysym))
+            Return (labTasti(liCodice \ 8) And (1 << (liCodice Mod 8))) <> 0
+        End Function
+
         ' Bit &H8000: the key is down now; bit 1: it was pressed since the last call for it.
         Public Function GetAsyncKeyState(ByVal vKey As Keys) As Short
             Dim liTasto = CInt(vKey) And &HFF
             Dim lbGiu As Boolean, lbPremuto As Boolean
             SyncLock moLock
-                lbGiu = moGiu.Contains(liTasto)
                 lbPremuto = moPremuti.Remove(liTasto)
             End SyncLock
             Select Case liTasto
                 Case Keys.ShiftKey : lbGiu = (Control.ModifierKeys And Keys.Shift) <> 0
                 Case Keys.ControlKey : lbGiu = (Control.ModifierKeys And Keys.Control) <> 0
                 Case Keys.Menu : lbGiu = (Control.ModifierKeys And Keys.Alt) <> 0
+                Case Keys.Tab : lbGiu = GiuSullaTastiera(XK_Tab)
+                Case Keys.Return : lbGiu = GiuSullaTastiera(XK_Return)
             End Select
             Return If(lbGiu, &H8000S, 0S) Or If(lbPremuto, 1S, 0S)
         End Function
