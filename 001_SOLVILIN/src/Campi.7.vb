@@ -508,6 +508,10 @@ Partial Public Class Campi
 
         mbInizioCampo = True
         lnIndexCampo = Array.IndexOf(moLstMenu, sender)
+        ' The focus can come back to the list after ListBoxLostFocus hid it, when the window was
+        ' deactivated and activated again: the list takes the menu text box's place again.
+        moLstMenu(lnIndexCampo).Visible = True
+        moTxtCampoMenu(lnIndexCampo).Visible = False
         msMemCampo = moLstMenu(lnIndexCampo).Text
         ' The item remembered when the list last lost focus is selected again on return.
         If miMemIndexLstMenu(lnIndexCampo) > -1 Then moLstMenu(lnIndexCampo).SetSelected(miMemIndexLstMenu(lnIndexCampo), True)

@@ -426,5 +426,8 @@ Public Class MessageBox
         My.Computer.Audio.Play(SOLVILIN.PathPrincipale & "\Suoni\MessageBox.wav", Microsoft.VisualBasic.AudioPlayMode.WaitToComplete)
         ' Reading starts only after the sound has finished.
         LeggiMessageBox()
+        ' Mono raises Shown and focuses the button before it activates the form. Active, the form can
+        ' close itself, and its owner gets the keyboard back.
+        Me.Activate()
     End Sub
 End Class

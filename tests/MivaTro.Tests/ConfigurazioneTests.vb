@@ -37,7 +37,8 @@ Public Class ConfigurazioneTests
     ''' </summary>
     Private Sub InvioERispondi(ParamArray pasRisposta() As String)
         Dim loRisposta As New Threading.Thread(Sub()
-                                                   Do Until Application.OpenForms.OfType(Of SOLVILIN.MessageBox).Any(Function(f) f.Visible)
+                                                   Dim loTempo = Stopwatch.StartNew()
+                                                   Do Until Application.OpenForms.OfType(Of SOLVILIN.MessageBox).Any(Function(f) f.Visible) OrElse loTempo.ElapsedMilliseconds > 30000
                                                        Threading.Thread.Sleep(50)
                                                    Loop
                                                    Threading.Thread.Sleep(800)

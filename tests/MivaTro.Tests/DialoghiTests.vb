@@ -14,8 +14,10 @@ Public Class DialoghiTests
     ''' them runs on the dialog's thread at that point (to look at the dialog while it is open). Chiama then runs here.
     ''' </summary>
     Private Function Durante(Of T)(poDialogo As System.Windows.Forms.Form, poChiama As Func(Of T), ParamArray paoTasti() As Object) As T
+        Dim lbRimasto As Boolean
         Dim loTastiera As New Threading.Thread(Sub()
-                                                   Do Until poDialogo.Visible
+                                                   Dim loTempo = Stopwatch.StartNew()
+                                                   Do Until poDialogo.Visible OrElse loTempo.ElapsedMilliseconds > 30000
                                                        Threading.Thread.Sleep(50)
                                                    Loop
                                                    Threading.Thread.Sleep(800)
@@ -28,11 +30,12 @@ Public Class DialoghiTests
                                                        Programma.PremiTasto(loTasto)
                                                        Threading.Thread.Sleep(400)
                                                    Next
-                                                   Programma.EscMentre(Function() poDialogo.Visible)
+                                                   lbRimasto = Programma.ChiudiDialogoRimasto(Function() poDialogo.Visible)
                                                End Sub)
         loTastiera.Start()
         Dim loRisultato = poChiama()
         loTastiera.Join()
+        Assert.False(lbRimasto, "The dialog stayed open after the last key.")
         Return loRisultato
     End Function
 

@@ -42,6 +42,11 @@ Public Module Programma
         Dim loContesto As New WindowsFormsSynchronizationContext
         moContesti.Add(loContesto)
         Threading.SynchronizationContext.SetSynchronizationContext(loContesto)
+        ' Application.Run also gives its thread an ApplicationContext (Mono keeps it in MWFThread), and
+        ' ShowDialog makes the active form a dialog's owner only there: the owner is activated again when
+        ' the dialog closes. A context without a main form, so that no later loop is told to end.
+        Dim loThread = GetType(Application).GetNestedType("MWFThread", Reflection.BindingFlags.NonPublic).GetProperty("Current").GetValue(Nothing)
+        loThread.GetType().GetProperty("Context").SetValue(loThread, New ApplicationContext())
         Dim loMenu As New MivaTro.MenuPrincipale
         loMenu.Show()
         Attendi(1000)
@@ -56,7 +61,7 @@ Public Module Programma
     ''' Returns the dialogs shown meanwhile, in order.
     ''' </summary>
     Public Function Premi(ParamArray pasTasti() As String) As List(Of Form)
-        Dim lbFatto, lbUscito As Boolean
+        Dim lbFatto, lbUscito, lbRimasto As Boolean
         Dim loDialoghi As New Dialoghi
         Application.AddMessageFilter(loDialoghi)
         Dim loTastiera As New Threading.Thread(Sub()
@@ -82,15 +87,17 @@ Public Module Programma
                                                    Next
                                                    lbFatto = True
                                                    ' A dialog still open keeps this thread's loop from returning.
-                                                   EscMentre(Function() Not lbUscito)
+                                                   lbRimasto = ChiudiDialogoRimasto(Function() Not lbUscito)
                                                End Sub)
         loTastiera.Start()
         Do Until lbFatto
             Attendi(20)
         Loop
         lbUscito = True
+        loTastiera.Join()
         Attendi(300)
         Application.RemoveMessageFilter(loDialoghi)
+        Assert.False(lbRimasto, "A dialog stayed open after the last key.")
         Return loDialoghi.Visti
     End Function
 
@@ -126,16 +133,24 @@ Public Module Programma
     End Class
 
     ''' <summary>
-    ''' Waits while pbAperto holds (a dialog is still open after the last key), pressing Esc every 30 s, so
-    ''' the test fails instead of waiting for good.
+    ''' Waits while pbAperto holds (a dialog is still open after the last key). Every 30 s it presses what
+    ''' closes a dialog, Esc and then Return (the Ok box ignores Esc), and returns whether it had to, so the
+    ''' test fails. A dialog that still stays open ends the test host, so the run fails instead of hanging.
     ''' </summary>
-    Public Sub EscMentre(pbAperto As Func(Of Boolean))
+    Public Function ChiudiDialogoRimasto(pbAperto As Func(Of Boolean)) As Boolean
         Dim loAttesa = Stopwatch.StartNew()
+        Dim liTasti As Integer
         Do While pbAperto()
             Threading.Thread.Sleep(100)
-            If loAttesa.ElapsedMilliseconds > 30000 Then PremiTasto("Escape") : loAttesa.Restart()
+            If loAttesa.ElapsedMilliseconds > 30000 Then
+                If liTasti = 4 Then Environment.FailFast("A dialog stays open after the last key.")
+                PremiTasto(If(liTasti Mod 2 = 0, "Escape", "Return"))
+                liTasti += 1
+                loAttesa.Restart()
+            End If
         Loop
-    End Sub
+        Return liTasti > 0
+    End Function
 
     ''' <summary>Waits, as a user does before the next key, until the voice has been silent for half a second (at most 30 s).</summary>
     Public Sub AttendiSilenzio()

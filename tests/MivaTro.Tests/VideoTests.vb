@@ -35,20 +35,9 @@ Public Class VideoTests
         Assert.Equal("ascoltoyoutube", Programma.MenuCorrente(poMenu).Tag)
     End Sub
 
-    ''' <summary>
-    ''' After a dialog of the library closes, Mono here often leaves no window, or no menu, with the
-    ''' keyboard (Windows gives it back to the menu): the test gives it back, as a click on the menu would.
-    ''' </summary>
-    Private Shared Sub Riattiva(poMenu As MivaTro.MenuPrincipale)
-        Process.Start("xdotool", "search --name ^MivaTro$ windowactivate --sync").WaitForExit()
-        Programma.MenuCorrente(poMenu).Focus()
-        Programma.Attendi(300)
-    End Sub
-
     ''' <summary>Types words in the search form and returns to the results.</summary>
     Private Shared Sub Cerca(poMenu As MivaTro.MenuPrincipale, psParole As String)
         Programma.Premi("Return", "=" & psParole, "Return")
-        Riattiva(poMenu)
     End Sub
 
     Private Function Voci(poMenu As MivaTro.MenuPrincipale) As String()
@@ -126,7 +115,6 @@ Public Class VideoTests
         Try
             ' An empty search is refused by the form; Esc leaves it, and nothing changes.
             Programma.Premi("Return", "Return", "Escape")
-            Riattiva(loMenu)
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
             Assert.Empty(Dati("Select CHIAVERICERCA From YOUTUBERICERCHERECENTI"))
 
@@ -182,13 +170,11 @@ Public Class VideoTests
         Dim loMenu = ApriVideo()
         Try
             Programma.Premi("Down", "Return", "=www.youtube.com/video", "Return sleep 4")
-            Riattiva(loMenu)
             Assert.Null(Player(loMenu))
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
 
             ' The id is the address's last eleven characters.
             Programma.Premi("Return", "=https://www.youtube.com/watch?v=kQ3vR8mZt2A", "Return")
-            Riattiva(loMenu)
             Assert.NotNull(Player(loMenu))
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
             ApriAscolto(loMenu)
@@ -207,10 +193,10 @@ Public Class VideoTests
             Cerca(loMenu, "quattro stagioni")
             Programma.Premi("Return")
             ApriAscolto(loMenu)
-            Programma.Premi("Up", "Up", "Up", "Up", "Return sleep 3")
-            Riattiva(loMenu)
-            Programma.Premi("Return sleep 3")
-            Riattiva(loMenu)
+            Programma.Premi("Up", "Up", "Up", "Up", "Return", "?", ".")
+            ' The box has closed itself, and the menu has the keyboard again: Down goes to the next item.
+            Assert.Contains("Inserisci in una lista", Mostrato(loMenu, "Down"))
+            Programma.Premi("Up", "Return", "?", ".")
             Assert.Equal({"Pz4dH9sKq1F||3723"}, Dati("Select IDVIDEO, TITOLO, DURATA From YOUTUBEPREFERITI"))
 
             Programma.Premi("Escape", "Escape", "Down", "Down", "Return")
@@ -270,7 +256,6 @@ Public Class VideoTests
             Assert.NotNull(Player(loMenu))
 
             Programma.Premi("Down", "Down", "Return", "End", "Return", "Return sleep 4")
-            Riattiva(loMenu)
             Assert.Empty(Dati("Select NOMELISTA From YOUTUBELISTE"))
             Assert.Empty(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
         Finally
@@ -289,12 +274,10 @@ Public Class VideoTests
             ApriAscolto(loMenu)
             ' With no list yet, a form asks the new list's name. The menu keeps its last item: Home first.
             Programma.Premi("Home", "Up", "Up", "Up", "Return sleep 4", "=Musica", "Return sleep 3")
-            Riattiva(loMenu)
             Assert.Equal({"Musica"}, Dati("Select NOMELISTA From YOUTUBELISTE"))
             Assert.Equal({"kQ3vR8mZt2A|252|1"}, Dati("Select IDVIDEO, DURATA, NRORDINE From YOUTUBELISTEVIDEO"))
             ' Again, into the existing list: the video already there is refused.
             Programma.Premi("Return sleep 2", "Return sleep 2", "Return sleep 4")
-            Riattiva(loMenu)
             Assert.Single(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
         Finally
             loMenu.Dispose()
@@ -357,9 +340,7 @@ Public Class VideoTests
             Dim loStringhe As New SOLVILIN.Stringhe
             ' Shuffle on, repetition on: each says so, and its item now offers to turn it off.
             Programma.Premi("Home", "Down", "Down", "Down", "Down", "Down", "Down", "Down", "Return", "?", ".")
-            Riattiva(loMenu)
             Programma.Premi("Up", "Return", "?", ".")
-            Riattiva(loMenu)
             Assert.Equal({Trim(loStringhe.Traduzioni("ripetizionedisattivazione")), Trim(loStringhe.Traduzioni("casualitadisattivazione"))},
                          Titoli(loMenu).Skip(6).Select(Function(lsVoce) Trim(loStringhe.EliminaAccenti(lsVoce))))
             ' Listening to the checked videos: the first and the last, in an order of chance; the first starts.
@@ -369,12 +350,9 @@ Public Class VideoTests
             Assert.Equal(lasScelti.OrderBy(Function(lsVoce) lsVoce), loForm.TGVociMenuSelezionate.OrderBy(Function(lsVoce) lsVoce))
             Assert.NotNull(Player(loMenu))
             ' Shuffle off: the checked videos are back in the list's order.
-            Riattiva(loMenu)
             Programma.Premi("Escape", "Escape", "Escape")
-            Riattiva(loMenu)
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
             Programma.Premi("End", "Return", "?", ".")
-            Riattiva(loMenu)
             Assert.Equal(lasScelti, loForm.TGVociMenuSelezionate)
         Finally
             loMenu.Dispose()
