@@ -1484,6 +1484,9 @@ LeggiMenuDimensioni:
                 End If
                 Me.SOLVILIN.TGPosizioneIngranditore = lnPosizione
                 splSeparatore.Dock = lnPosizione
+                ' Under Mono a new Dock starts from the bounds last set in code (Top 0 here), and a
+                ' layout that ends there moves nothing on screen: they are set to where the strip is.
+                moPictureBoxIngranditore.Top = moPictureBoxIngranditore.Top
                 moPictureBoxIngranditore.Dock = lnPosizione
                 Call TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                 lsSql = "Update SCHERMO set POSIZIONEINGRANDITORE=" & lnPosizione

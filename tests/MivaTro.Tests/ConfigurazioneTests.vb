@@ -249,22 +249,53 @@ Public Class ConfigurazioneTests
         End Try
     End Sub
 
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal psNome As IntPtr) As IntPtr
+    Private Declare Function XCloseDisplay Lib "libX11" (ByVal poDisplay As IntPtr) As Integer
+    Private Declare Function XDefaultRootWindow Lib "libX11" (ByVal poDisplay As IntPtr) As IntPtr
+    Private Declare Function XTranslateCoordinates Lib "libX11" (ByVal poDisplay As IntPtr, ByVal poDa As IntPtr, ByVal poA As IntPtr, ByVal piX As Integer, ByVal piY As Integer,
+                                                                 ByRef piXA As Integer, ByRef piYA As Integer, ByRef poFiglio As IntPtr) As Boolean
+
+    ''' <summary>Top and bottom of a control's client area on the screen, as the X server has it.</summary>
+    Private Function SulloSchermo(poControllo As Control) As Integer()
+        Dim loDisplay = XOpenDisplay(IntPtr.Zero)
+        Dim liX, liY As Integer
+        Try
+            XTranslateCoordinates(loDisplay, poControllo.Handle, XDefaultRootWindow(loDisplay), 0, 0, liX, liY, IntPtr.Zero)
+        Finally
+            XCloseDisplay(loDisplay)
+        End Try
+        Return {liY, liY + poControllo.ClientSize.Height}
+    End Function
+
+    ''' <summary>
+    ''' The strip on screen at the top of the window's client area, or at its bottom, and its text inside it.
+    ''' </summary>
+    Private Sub BarraSulloSchermo(poMenu As MivaTro.MenuPrincipale, pbInAlto As Boolean)
+        Dim liFinestra = SulloSchermo(poMenu)
+        Dim liBarra = SulloSchermo(Ingranditore(poMenu).Parent)
+        Dim liTesto = SulloSchermo(Ingranditore(poMenu).Ingranditore)
+        Assert.Equal(If(pbInAlto, liFinestra(0), liFinestra(1)), If(pbInAlto, liBarra(0), liBarra(1)))
+        Assert.InRange(liTesto(0), liBarra(0), liBarra(1))
+        Assert.InRange(liTesto(1), liBarra(0), liBarra(1))
+    End Sub
+
     <Fact>
     Public Sub PosizioneInAltoEInBasso()
         Dim loMenu = Programma.Avvia()
         Try
+            BarraSulloSchermo(loMenu, False)
             Apri(loMenu, "configurazione", "schermo", "caratteriingranditi", "posizioneingranditore", "alto")
             Assert.Equal(1, CInt(Riga("SCHERMO", "POSIZIONEINGRANDITORE")))
-            Assert.Equal(DockStyle.Top, Ingranditore(loMenu).Parent.Dock)
+            BarraSulloSchermo(loMenu, True)
         Finally
             loMenu.Dispose()
         End Try
         loMenu = Programma.Avvia()
         Try
-            Assert.Equal(DockStyle.Top, Ingranditore(loMenu).Parent.Dock)
+            BarraSulloSchermo(loMenu, True)
             Apri(loMenu, "configurazione", "schermo", "caratteriingranditi", "posizioneingranditore", "basso")
             Assert.Equal(2, CInt(Riga("SCHERMO", "POSIZIONEINGRANDITORE")))
-            Assert.Equal(DockStyle.Bottom, Ingranditore(loMenu).Parent.Dock)
+            BarraSulloSchermo(loMenu, False)
         Finally
             loMenu.Dispose()
         End Try
