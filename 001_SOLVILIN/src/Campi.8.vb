@@ -207,6 +207,12 @@ Partial Public Class Campi
             mbAnnullato = False
             Exit Sub
         End If
+        ' As in the date boxes: after Esc the field neither closes the form nor is read. Under Mono the
+        ' focused field is told it lost the focus while the closed dialog's window is destroyed, and
+        ' a Close there disposed the form, which told the field again, until the stack overflowed.
+        If mbEsc Then
+            Exit Sub
+        End If
 
         Dim liI As Integer = Array.IndexOf(moTxtCampo, sender)
 

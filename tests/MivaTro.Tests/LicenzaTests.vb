@@ -27,9 +27,9 @@ Public Class LicenzaTests
             Assert.False(loMenu.UtenteAbilitato())
             ' internet, Yes (go on), Yes (I have an identifier), identifier and password: refused (the
             ' box closes itself); asked again: Yes, an empty identifier (refused by the form, whose box
-            ' closes itself), Esc: asked again; Cancel, No. "?" waits for each box or form.
+            ' closes itself), Tab to the password, Esc: asked again; Cancel, No. "?" waits for each box or form.
             Dim loTesti = Messaggi("Return", "?", "Return", "?", "Return", "?", "=mario", "Return", "=segreta", "Return", "?",
-                                   "?", "Return", "?", "Tab", "Tab", "?", ".", "Escape", "?", "Escape", "?", "Escape")
+                                   "?", "Return", "?", "Tab", "Tab", "?", ".", "Tab", "Escape", "?", "Escape", "?", "Escape")
             Assert.Equal({Testo("operazionenonconsentita"), Testo("seigiainpossessodiunidentificativo"), Testo("utentenonvalidonomivatro"),
                           Testo("seigiainpossessodiunidentificativo")}, loTesti.Take(4))
             Assert.StartsWith(Trim(Testo("ilcampo")) & " " & Trim(Testo("identificativo")) & ".", loTesti(4))
