@@ -374,6 +374,7 @@ Partial Public Class Campi
                     moTxtCampoAnno(j).Left = moLblTitolo(j).Left + moLblTitolo(j).Width + 12 + moTxtCampoGiorno(j).Width + 2 + moTxtCampoMese(j).Width + 2
                     'aumento la dimensione del TextBox Anno per riempire la parola
                     moTxtCampoAnno(j).Width = Convert.ToInt32(lgGraphics.MeasureString("0000", moTxtCampoMese(j).Font).Width)
+                    lgGraphics.Dispose()
                 End If
             Else
                 If piTipo = Campi.Tipo.Menu Then

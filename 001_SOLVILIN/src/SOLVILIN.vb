@@ -176,6 +176,10 @@ Public Class SOLVILIN
         ' The height fits one line of text, measured on "0", plus one 3D border above and one
         ' below.
         poObject.Height = Convert.ToInt32(loGraphics.MeasureString("0", poObject.Font).Height) + (Windows.Forms.SystemInformation.Border3DSize.Height * 2)
+        ' Each Graphics of a window is disposed on this thread: left to the finalizer, its cairo surface
+        ' would be unlinked on the finalizer's thread from a list that cairo does not lock, and the heap
+        ' is corrupted when this thread links or unlinks another surface at the same time.
+        loGraphics.Dispose()
 
     End Sub
 
@@ -192,6 +196,7 @@ Public Class SOLVILIN
         ' The height is one line per item plus four 3D border heights. For example, 5 items at 15
         ' px with a 2 px border give 75 + 8 = 83. An empty list keeps its height.
         poListBox.Height = Convert.ToInt32(loGraphics.MeasureString("0", poListBox.Font).Height) * poListBox.Items.Count + (Windows.Forms.SystemInformation.Border3DSize.Height * 4)
+        loGraphics.Dispose()
 
     End Sub
 
@@ -212,6 +217,7 @@ Public Class SOLVILIN
             liWidth = Convert.ToInt32(loGraphics.MeasureString(Convert.ToString(poListBox.Items(liCounter)), poListBox.Font).Width)
             liMaxWidth = Math.Max(liMaxWidth, liWidth)
         Next
+        loGraphics.Dispose()
         poListBox.Width = liMaxWidth + 24
     End Sub
 
@@ -227,6 +233,7 @@ Public Class SOLVILIN
         loGraphics = poForm.CreateGraphics
 
         Dim w As Integer = Convert.ToInt32(loGraphics.MeasureString(Convert.ToString(poForm.Text), Windows.Forms.SystemInformation.MenuFont).Width)
+        loGraphics.Dispose()
         Return w + (Windows.Forms.SystemInformation.FixedFrameBorderSize.Width * 10)
 
     End Function

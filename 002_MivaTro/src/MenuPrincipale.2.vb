@@ -1334,6 +1334,7 @@ CaricaMenu:
                 Me.SOLVILIN.TGHeightIngranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
 
 LeggiMenuDimensioni:
+                loGraphics.Dispose()
                 moForm(miIndiceFormCorrente).LeggiMenu()
                 Do
                     Application.DoEvents()
@@ -1355,6 +1356,7 @@ LeggiMenuDimensioni:
                     Case "zero"
                         miVociMenuVisibili = (Me.Height - moForm(miIndiceFormCorrente).TGNomeMenu(0).Height - System.Windows.Forms.SystemInformation.CaptionHeight * 2 - System.Windows.Forms.SystemInformation.Border3DSize.Height * 10) / Convert.ToInt32(loGraphics.MeasureString("0", moForm(miIndiceFormCorrente).TGMenu(0).Font).Height)
                 End Select
+                loGraphics.Dispose()
 
                 miMemVociMenuVisibili = miVociMenuVisibili
                 mbHeightAutofit = True

@@ -80,6 +80,7 @@ Partial Public Class MenuPrincipale
                 G = moForm(miIndiceFormCorrente).TGMenu(0).CreateGraphics
                 liPrenoteHeight = Me.Height - SystemInformation.CaptionHeight * 2 - moForm(miIndiceFormCorrente).TGNomeMenu(0).Height
                 sizef = G.MeasureString("0", moForm(miIndiceFormCorrente).TGMenu(0).Font)
+                G.Dispose()
                 ' In full screen, room is kept for two text rows of the menu, the menu name label
                 ' and two caption heights, and the magnifier gets the rest less twenty 3D borders.
                 ' For example, height 1000, caption 23, label 20, text 16 and border 2 gives
@@ -98,6 +99,7 @@ Partial Public Class MenuPrincipale
                     G = moForm(miIndiceFormCorrente).TGMenu(0).CreateGraphics
                     liPrenoteHeight = Me.Height - SystemInformation.CaptionHeight * 2 - moForm(miIndiceFormCorrente).TGNomeMenu(0).Height
                     sizef = G.MeasureString("0", moForm(miIndiceFormCorrente).TGMenu(0).Font)
+                    G.Dispose()
                     liPrenoteHeightF = liPrenoteHeight - Convert.ToInt32(sizef.Height) * miVociMenuVisibili
                     liPrenoteHeight = liPrenoteHeightF - SystemInformation.Border3DSize.Height * 20
                     .SOLVILIN.TGSintesiVocale.ing.Height = liPrenoteHeight
@@ -154,6 +156,7 @@ Partial Public Class MenuPrincipale
                     Dim sizef As SizeF
                     liPrenoteHeight = .TGMenu(j).Height + .TGNomeMenu(j).Height + SystemInformation.CaptionHeight * 2
                     sizef = G.MeasureString("0", moForm(miIndiceFormCorrente).TGMenu(0).Font)
+                    G.Dispose()
                     ' A list is stretched to fill its window only when at least one more text row
                     ' would fit.
                     If liPrenoteHeight + Convert.ToInt32(sizef.Height) < .Height Then
