@@ -118,7 +118,7 @@ Public Class GestioneFile
                     ' Fixed and 5 is CDRom. Other types are read out as their number.
                     TGMenu.Items.Add(Replace(DR.Name, "\", ""))
                     TGVociMenu(x) = "sceltadeldisco|" + Replace(DR.Name, "\", "")
-                    TGVociMenuLettura(x) = Replace(DR.Name, "\", "")
+                    If SOLVILIN.TGLingua = "IT" Then TGVociMenuLettura(x) = Replace(DR.Name, "\", "")
                     x = x + 1
                     ReDim Preserve TGDettagliMenu(TGMenu.Items.Count - 1)
                     TGDettagliMenu(TGMenu.Items.Count - 1) = DR.DriveType
@@ -137,6 +137,8 @@ Public Class GestioneFile
                 ' most four rows.
                 ReDim TGVociMenu(3)
                 ReDim TGVociMenuLettura(3)
+                ' Recent folders have no F1 details.
+                ReDim TGDettagliMenu(3)
                 For i = 0 To DataSet.Tables("CartelleRecenti").Rows.Count - 1
                     msPathFile = DataSet.Tables("CartelleRecenti").Rows(i)(0).ToString
                     ' A two-character path is a drive root, so C: is shown as C followed by the
@@ -205,13 +207,15 @@ Public Class GestioneFile
                             ' after sceltadeldisco|, and the Enter handler uses it as the new
                             ' msDisco.
                             ReDim TGVociMenu(Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\").Count - 1)
+                            ' Folders have no F1 details.
+                            ReDim TGDettagliMenu(UBound(TGVociMenu))
                             If SOLVILIN.TGLingua = "IT" Then
                                 ReDim TGVociMenuLettura(Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\").Count - 1)
                             End If
                             For Each Cartella As String In Directory.GetDirectories(msDisco.TrimEnd("/"c) + "\")
                                 TGMenu.Items.Add(IO.Path.GetFileName(Cartella))
                                 TGVociMenu(conta) = "sceltadeldisco|" + IO.Path.Combine(msDisco, IO.Path.GetFileName(Cartella))
-                                TGVociMenuLettura(conta) = IO.Path.GetFileName(Cartella)
+                                If SOLVILIN.TGLingua = "IT" Then TGVociMenuLettura(conta) = IO.Path.GetFileName(Cartella)
                                 conta = conta + 1
                             Next Cartella
                     End Select
@@ -339,7 +343,7 @@ Public Class GestioneFile
                                     TGMenu.Items.Add(Replace(DataSet.Tables("Query").Rows(i)(2).ToString, "###disco###", msVoceMenu))
                                 End If
                                 TGVociMenu(conta) = Replace(DataSet.Tables("Query").Rows(i)(1).ToString, "###disco###", msVoceMenu)
-                                TGVociMenuLettura(conta) = Replace(TGStringhe.ParoleSpeciali(DataSet.Tables("Query").Rows(i)(2).ToString), "###disco###", msVoceMenu)
+                                If SOLVILIN.TGLingua = "IT" Then TGVociMenuLettura(conta) = Replace(TGStringhe.ParoleSpeciali(DataSet.Tables("Query").Rows(i)(2).ToString), "###disco###", msVoceMenu)
                                 conta = conta + 1
                             End If
                         End If
@@ -603,6 +607,8 @@ Public Class GestioneFile
                                     ' Dispose ends ShowDialog, and Chiama returns msPathFile.
                                     Me.Dispose()
                                 Else
+                                    ' The refused path is not returned if the dialog is then closed.
+                                    msPathFile = Nothing
                                     mbNonLeggere = True
                                     mbExitLeggiNo = True
                                     tmrMenuActivated.Enabled = True
@@ -709,6 +715,7 @@ Public Class GestioneFile
                                 mbExitLeggiSi = True
                                 Me.Dispose()
                             Else
+                                msPathFile = Nothing
                                 mbNonLeggere = True
                                 mbExitLeggiNo = True
                                 tmrMenuActivated.Enabled = True
@@ -758,6 +765,8 @@ Public Class GestioneFile
                                     mbExitLeggiSi = True
                                     Me.Dispose()
                                 Else
+                                    ' The refused path is not returned if the dialog is then closed.
+                                    msPathFile = Nothing
                                     mbNonLeggere = True
                                     mbExitLeggiNo = True
                                     tmrMenuActivated.Enabled = True
@@ -898,9 +907,9 @@ Public Class GestioneFile
                             msStackMenu(2) = "sceltadeldisco"
                             msStackMenu(1) = "sceltaguidata"
                             msStackMenu(0) = "sceltadiunfile"
-                            msStackNomeMenu(2) = TGStringhe.Traduzioni("sceltadeldisco")
-                            msStackNomeMenu(1) = TGStringhe.Traduzioni("sceltadiunfile")
-                            msStackNomeMenu(0) = Mid(msDisco, 1, 2) + "," + TGStringhe.Traduzioni("radice")
+                            msStackNomeMenu(2) = Mid(msDisco, 1, 2) + "," + TGStringhe.Traduzioni("radice")
+                            msStackNomeMenu(1) = TGStringhe.Traduzioni("sceltadeldisco")
+                            msStackNomeMenu(0) = TGStringhe.Traduzioni("sceltadiunfile")
                             miContaMenu = 3
                             msDisco = Mid(msDisco, 1, 2)
                             ' SendKeys only queues the Escape, so the back step runs in a later

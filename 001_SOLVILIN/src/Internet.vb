@@ -52,7 +52,8 @@ Public Class Internet
             AddHandler loWebClient.DownloadFileCompleted, AddressOf DownloadCompletato
         End If
 
-        loWebClient.DownloadFileAsync(New Uri(psLinkFile), psPathFile)
+        ' The path goes with the download, so that a failed one leaves no file behind.
+        loWebClient.DownloadFileAsync(New Uri(psLinkFile), psPathFile, psPathFile)
 
         mbDownloadCompletato = False
         Do While mbDownloadCompletato = False
@@ -60,10 +61,11 @@ Public Class Internet
         Loop
     End Sub
 
-    Private Sub DownloadCompletatoMessage()
+    Private Sub DownloadCompletatoMessage(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         Dim loMessageBox As New MessageBox
         My.Computer.Audio.Stop()
-        Dim lsMessaggio As String = TGStringhe.Traduzioni("estatacompletatalaricezionedelfile") & " " & msPathFile
+        If Not IsNothing(e.Error) Then File.Delete(e.UserState)
+        Dim lsMessaggio As String = TGStringhe.Traduzioni(If(IsNothing(e.Error), "estatacompletatalaricezionedelfile", "nonestatacompletatalaricezionedelfile")) & " " & msPathFile
         loMessageBox.SOLVILIN.TGSintesiVocale.ing.Dock = SOLVILIN.TGPosizioneIngranditore
         loMessageBox.SOLVILIN.TGSintesiVocale.ing.Visible = Not (SOLVILIN.TGIngranditoreDisattivato)
         loMessageBox.SOLVILIN.TGSintesiVocale.ing.Height = SOLVILIN.TGHeightIngranditore
@@ -78,8 +80,10 @@ Public Class Internet
         mbDownloadCompletato = True
     End Sub
 
-    Private Sub DownloadCompletato()
+    Private Sub DownloadCompletato(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
         My.Computer.Audio.Stop()
+        ' A failed download leaves an empty or partial file, which must not pass for the one asked for.
+        If Not IsNothing(e.Error) Then File.Delete(e.UserState)
         mbDownloadCompletato = True
     End Sub
 
@@ -103,14 +107,18 @@ Public Class Internet
             Dim loResponse As WebResponse = loRequest.GetResponse()
             Dim liByteRicevuti As Integer = 0
             Dim lcByte(128) As Byte
+            ' One decoder for the whole page keeps a character whose bytes two reads split.
+            Dim loDecoder As Decoder = Encoding.UTF8.GetDecoder()
+            Dim lcCaratteri(128) As Char
             Dim loStream As Stream = loResponse.GetResponseStream()
             liByteRicevuti = loStream.Read(lcByte, 0, 128)
             Dim loContenuto As New StringBuilder("")
 
             Do While liByteRicevuti <> 0
-                loContenuto.Append(Encoding.UTF8.GetString(lcByte, 0, liByteRicevuti))
+                loContenuto.Append(lcCaratteri, 0, loDecoder.GetChars(lcByte, 0, liByteRicevuti, lcCaratteri, 0))
                 liByteRicevuti = loStream.Read(lcByte, 0, 128)
             Loop
+            loResponse.Close()
 
             My.Computer.Audio.Stop()
             Return loContenuto.ToString()
@@ -142,12 +150,13 @@ Public Class Internet
         Dim ldLastModCamera As DateTime = Nothing
         Dim liContaHeaders As Integer
 
-        For liContaHeaders = 0 To loResponse.Headers.Count
+        For liContaHeaders = 0 To loResponse.Headers.Count - 1
             If loResponse.Headers.Keys(liContaHeaders) = "Last-Modified" Then
                 ldLastModCamera = loResponse.Headers.Item(liContaHeaders)
                 Exit For
             End If
         Next
+        loResponse.Close()
 
         Dim ldLastModificata As DateTime
         ldLastModificata = File.GetLastWriteTime(SOLVILIN.PathPrincipale() & "\" & psNomePlugin & ".exe")

@@ -361,6 +361,8 @@ Public Class Menu
             miIndiceListBox = miIndiceListBox - 1
 
             ReDim Preserve Me.TGMenu(miIndiceListBox)
+            ' The details written and read from now on are those of the menu now on top.
+            TGDettagliMenu = TGArrayDettagliMenu(miIndiceListBox)
 
             ' TGVociMenu and TGVociMenuLettura hold only the top menu's entries. They are rebuilt
             ' from the database for the menu now on top, in NRORDINE order, to line up with its
@@ -741,7 +743,9 @@ Public Class Menu
                     TGMenu(miIndiceListBox).Items(ll_i) = psNuovaVoce
                 End If
 
-                TGVociMenuLettura(ll_i) = psNuovaVoce
+                If SOLVILIN.TGLingua = "IT" Then
+                    TGVociMenuLettura(ll_i) = psNuovaVoce
+                End If
 
                 ' "#NOCHANGE#" keeps the existing detail; an empty string clears it.
                 If psNuovoDettaglio <> "#NOCHANGE#" Then
@@ -764,8 +768,17 @@ Public Class Menu
     Public Sub EliminaVoceMenu(psVoce As String)
 
         ' Removes the first item whose displayed text equals psVoce. In Italian that text has its
-        ' accents stripped.
-        TGMenu(miIndiceListBox).Items.Remove(psVoce)
+        ' accents stripped. The ids, readings and details of the items after it move up one place,
+        ' so they stay in line with the items.
+        Dim liVoce As Integer = TGMenu(miIndiceListBox).Items.IndexOf(psVoce)
+        If liVoce >= 0 Then
+            TGMenu(miIndiceListBox).Items.RemoveAt(liVoce)
+            Array.Copy(TGVociMenu, liVoce + 1, TGVociMenu, liVoce, UBound(TGVociMenu) - liVoce)
+            Array.Copy(TGDettagliMenu, liVoce + 1, TGDettagliMenu, liVoce, UBound(TGDettagliMenu) - liVoce)
+            If SOLVILIN.TGLingua = "IT" Then
+                Array.Copy(TGVociMenuLettura, liVoce + 1, TGVociMenuLettura, liVoce, UBound(TGVociMenuLettura) - liVoce)
+            End If
+        End If
 
         SOLVILIN.HeightAutofitListBox(TGMenu(miIndiceListBox))
         SOLVILIN.WidthAutofitListBox(TGMenu(miIndiceListBox))

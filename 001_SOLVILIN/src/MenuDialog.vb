@@ -580,6 +580,7 @@ Public Class MenuDialog
 		Static sbGiaAttivato As Boolean
 
 		If Not sbGiaAttivato Then
+			sbGiaAttivato = True
 			' The timer has an interval of 1, so reading starts after Activated returns and not
 			' inside it.
 			tmrMenuActivated.Enabled = True

@@ -22,6 +22,8 @@ Public Class MessageBox
     Private mbSelezionaUltimoMenu As Boolean
     Private mbSelezionaPrimoMenu As Boolean
     Private mbNonLeggere As Boolean
+    Private mbScelto As Boolean
+    Private mbLetto As Boolean
 
     Enum Bottoni
         Ok = 0
@@ -175,8 +177,11 @@ Public Class MessageBox
             Me.Height = 12 + txtDescrizione.Height + 12 + moLstButton.Height + 12 + 38
         End If
 
-        ' Blocks until a handler calls Dispose, then returns the stored result.
+        ' Blocks until the form is closed, then returns the stored result. Closed with no choice, by
+        ' the window's close command or once read with pbChiudiForm, a list box answers Cancel, as
+        ' Escape does; an Ok box answers Ok.
         Me.ShowDialog()
+        If Not mbScelto And piBottoni <> Bottoni.Ok Then miValore = Valori.Cancel
         Return miValore
     End Function
 
@@ -190,6 +195,8 @@ Public Class MessageBox
         Dim sParoleSpeciali As String
         Dim sTemp As String
 
+        ' A button focused before Shown has started the reading waits for it: Shown calls this again.
+        If Not mbLetto Then Exit Sub
         ' Pumps messages in 10 ms slices until speech ends. Handlers can run again during this
         ' loop.
         Do
@@ -255,6 +262,7 @@ Public Class MessageBox
                                 miValore = Bottoni.OkCancel
                         End Select
                 End Select
+                mbScelto = True
                 Me.Close()
             ' Left moves the selection one item back. VaiAvanti makes SelectedIndexChanged step
             ' forward again, and the result is always Cancel.
@@ -262,6 +270,7 @@ Public Class MessageBox
                 mbMenuVaiAvanti = True
                 mbNonLeggere = True
                 miValore = Bottoni.OkCancel
+                mbScelto = True
                 Me.Close()
         End Select
     End Sub
@@ -426,6 +435,10 @@ Public Class MessageBox
         My.Computer.Audio.Play(SOLVILIN.PathPrincipale & "\Suoni\MessageBox.wav", Microsoft.VisualBasic.AudioPlayMode.WaitToComplete)
         ' Reading starts only after the sound has finished.
         LeggiMessageBox()
+        ' The button may have got the focus already, while the title was read (or, as Windows
+        ' gives it, before Shown): it waits for the text now.
+        mbLetto = True
+        If moBtnOk IsNot Nothing AndAlso moBtnOk.Focused Then ButtonGotFocus(moBtnOk, e)
         ' Mono raises Shown and focuses the button before it activates the form. Active, the form can
         ' close itself, and its owner gets the keyboard back.
         Me.Activate()

@@ -342,7 +342,7 @@ Public Class SOLVILIN
         liIdx = InStr(Application.StartupPath, "Plugins")
         If liIdx > 0 Then
             If lsTmp = "MivaTro" Then
-                lsPath = lsPath = Mid(Application.StartupPath, 1, 10)
+                lsPath = Mid(Application.StartupPath, 1, 10)
             Else
                 ' For "C:\Src\Plugins\Foo", "Plugins" is found at position 8, so the result is
                 ' "C:\Src\MivaTro\bin\Debug".

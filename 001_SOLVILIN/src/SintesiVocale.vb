@@ -122,6 +122,7 @@ Public Class SintesiVocale
     ''' <param name="piSelLenght">Lunghezza della selezione.</param>
     ''' <param name="pbIngranditore">Variabile che attiva l'ingranditore del testo.</param>
     Public Sub LeggiCarattere(pcCarattere As Char, Optional psVoce As String = "", Optional piSelStart As Integer = 0, Optional piSelLenght As Integer = 0, Optional pbIngranditore As Boolean = True)
+        If IsNothing(TGStringhe) Then TGStringhe = New Stringhe
         ' Asc returns the code in the system ANSI code page, so this test depends on that page.
         ' This branch passes no voice or selection, so the magnifier shows the spoken word itself.
         If Asc(pcCarattere) = 147 Or Asc(pcCarattere) = 148 Then 'LETTERE VIRGO ALTE
@@ -192,6 +193,7 @@ Public Class SintesiVocale
         ' This shows text in the magnifier like Leggi but neither speaks nor cancels current
         ' speech.
         mbStop = False
+        If IsNothing(TGStringhe) Then TGStringhe = New Stringhe
 
         If pbIngranditore Then
             Dim oSOLVILIN As SOLVILIN

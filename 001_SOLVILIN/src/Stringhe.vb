@@ -42,8 +42,9 @@ Public Class Stringhe
 
                         lbInizioFine = True
 
+                        ' A lone mark is all kept by the Right below.
                         If Len(lasParole(i)) = 1 Then
-                            lsParola = Mid(lasParole(i), 1, 1)
+                            lsParola = ""
                         Else
                             lsParola = Mid(lasParole(i), 1, Len(lasParole(i)) - 2)
                         End If
@@ -194,6 +195,9 @@ Public Class Stringhe
         EliminaApostrofi = psStringa
 
         EliminaApostrofi = Replace(EliminaApostrofi, "quell'", "")
+        EliminaApostrofi = Replace(EliminaApostrofi, "dall'", "")
+        EliminaApostrofi = Replace(EliminaApostrofi, "nell'", "")
+        EliminaApostrofi = Replace(EliminaApostrofi, "sull'", "")
         EliminaApostrofi = Replace(EliminaApostrofi, "all'", "")
         EliminaApostrofi = Replace(EliminaApostrofi, "dell'", "")
         EliminaApostrofi = Replace(EliminaApostrofi, "un'", "")

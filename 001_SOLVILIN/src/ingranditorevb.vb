@@ -40,7 +40,7 @@ Public Class ingranditorevb
         InitializeComponent()
     End Sub
 
-    Private Sub Ingranditore_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Ingranditore.GotFocus, Ingranditore.GotFocus
+    Private Sub Ingranditore_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Ingranditore.GotFocus
         SendKeys.Send("{TAB}")
     End Sub
 

@@ -1,8 +1,8 @@
 ' Stand-in for the video site's search results page: searches its own small catalogue (Catalogo.txt:
-' id, duration, title) by the words of the query and answers in the results page's HTML shape.
+' id, duration, title) by the words of the query and answers in the results page's HTML shape:
+' UTF-8, with only the characters that HTML reserves escaped.
 Imports System.Globalization
 Imports System.IO
-Imports System.Net
 Imports System.Text
 
 Friend Module RicercaVideo
@@ -18,9 +18,9 @@ Friend Module RicercaVideo
             If lnPunti > 0 Then loTrovati.Add(New KeyValuePair(Of Integer, String())(lnPunti, lasVideo))
         Next
         Dim loPagina As New StringBuilder("<!DOCTYPE html><html lang=""it""><head><meta charset=""utf-8""><title>" &
-                                          WebUtility.HtmlEncode(psRicerca) & " - YouTube</title></head><body><ol class=""item-section"">" & vbLf)
+                                          System.Security.SecurityElement.Escape(psRicerca) & " - YouTube</title></head><body><ol class=""item-section"">" & vbLf)
         For Each loVideo In loTrovati.OrderByDescending(Function(loT) loT.Key)
-            Dim lsTitolo As String = WebUtility.HtmlEncode(loVideo.Value(2))
+            Dim lsTitolo As String = System.Security.SecurityElement.Escape(loVideo.Value(2))
             loPagina.Append("<li><div class=""yt-lockup yt-lockup-tile yt-lockup-video""><div class=""yt-lockup-content"">" &
                             "<h3 class=""yt-lockup-title ""><a href=""/watch?v=" & loVideo.Value(0) & """ class=""yt-uix-tile-link yt-ui-ellipsis yt-ui-ellipsis-2"" title=""" &
                             lsTitolo & """ dir=""ltr"">" & lsTitolo & "</a><span class=""accessible-description""> - Durata: " & loVideo.Value(1) &

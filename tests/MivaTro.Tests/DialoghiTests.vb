@@ -122,14 +122,22 @@ Public Class DialoghiTests
             loDb.ApriConnessione(loFile.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
             Assert.Equal(lsCartella, loDb.Query("Select PATH From CARTELLERECENTI", "CartelleRecenti").Tables(0).Rows(0)(0))
             loDb.ChiudiConnessione()
-            ' The recent folders come last in the first menu.
+            ' The recent folders come last in the first menu. They have no details: F1 reads nothing.
             loFile = New GestioneFile
-            Assert.Equal(Path.Combine(lsCartella, "altro.mp3"), Durante(loFile, Function() loFile.Chiama(loIngranditore, "altro.mp3"), "Up", "Return", "Return"))
+            Dim lsVoce As String
+            Assert.Equal(Path.Combine(lsCartella, "altro.mp3"), Durante(loFile, Function() loFile.Chiama(loIngranditore, "altro.mp3"), "Up", "Return", "F1",
+                                                                       New Action(Sub() lsVoce = Ingranditore(loFile.SOLVILIN)), "Return"))
+            Assert.EndsWith(lsNome, lsVoce)
             ' This machine's disk is "/".
             loFile = New GestioneFile
             Assert.Equal("/altro.mp3", Durante(loFile, Function() loFile.Chiama(loIngranditore, "altro.mp3"), "Return", "Return", "Return"))
+            ' "Salva in Documenti" over a file there, overwriting refused, then the dialog left: no path.
+            File.WriteAllText(Path.Combine(lsDocumenti, lsNome & ".mp3"), "")
+            loFile = New GestioneFile
+            Assert.Null(Durante(loFile, Function() loFile.Chiama(loIngranditore, lsNome & ".mp3"), "Down", "Down", "Return", "Return", "Down", "Return", "Escape", "Escape"))
         Finally
             If Directory.Exists(lsCartella) Then Directory.Delete(lsCartella)
+            File.Delete(Path.Combine(lsDocumenti, lsNome & ".mp3"))
         End Try
     End Sub
 
@@ -156,10 +164,42 @@ Public Class DialoghiTests
         Assert.All(loValori, Sub(v) Assert.Null(v))
         Dim loMsg As New MessageBox
         Assert.Equal(MessageBox.Valori.Cancel, Durante(loMsg, Function() loMsg.Chiama("Continuare?", MessageBox.Bottoni.YesNo), "Left"))
+        ' Closed once read, with no choice, it answers Cancel too.
+        loMsg = New MessageBox
+        Assert.Equal(MessageBox.Valori.Cancel, Durante(loMsg, Function() loMsg.Chiama("Continuare?", MessageBox.Bottoni.YesNo, True)))
         Dim loIngranditore As New PictureBox
         For Each lsTasto In {"Escape", "Left"}
             Dim loMenu As New MenuDialog
             Assert.Equal(-1, Durante(loMenu, Function() loMenu.Chiama(loIngranditore, "domanda", {"si", "no"}), "Down", lsTasto))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub MenuTogliVoceECambiaDettaglioDopoUnSottomenu()
+        Dim loMenu As New SOLVILIN.Menu
+        loMenu.Show()
+        Try
+            loMenu.CreaMenu("prova", "Prova", "MenuPrincipale")
+            loMenu.AggiungiVoceMenu("Uno", "uno", "Il primo")
+            loMenu.AggiungiVoceMenu("Due", "due", "Il secondo")
+            loMenu.AggiungiVoceMenu("Tre", "tre", "Il terzo")
+            loMenu.ChiamaMenu("prova")
+            ' The items after a removed one keep their own ids, readings and details.
+            loMenu.EliminaVoceMenu(loMenu.TGMenu(0).Items(1))
+            Programma.Premi("Down", "F1")
+            Assert.Equal("Il terzo", Ingranditore(loMenu.SOLVILIN))
+            Assert.Equal({"uno", "tre"}, loMenu.TGVociMenu.Take(2))
+            ' A detail changed once a submenu is closed is the one F1 reads.
+            loMenu.CreaMenu("provasotto", "Sotto", "MenuPrincipale")
+            loMenu.AggiungiVoceMenu("Quattro", "quattro", "Il quarto")
+            loMenu.ChiamaMenu("provasotto")
+            loMenu.ChiudiMenu()
+            loMenu.CancellaMenu()
+            loMenu.ModificaVoceMenu("tre", "Tre", "Il terzo, cambiato", True)
+            Programma.Premi("F1")
+            Assert.Equal("Il terzo, cambiato", Ingranditore(loMenu.SOLVILIN))
+        Finally
+            loMenu.Dispose()
+        End Try
     End Sub
 End Class

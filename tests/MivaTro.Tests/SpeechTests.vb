@@ -30,6 +30,13 @@ Public Class SpeechTests
         Assert.True(lbParla)
         Assert.True(lbFinito)
         Assert.Equal("configurazione", Trim(loSintesi.ing.Visualizza))
+        ' A character, or text shown without speech, needs no reading before it.
+        loSintesi = New SOLVILIN.SintesiVocale
+        loSintesi.LeggiCarattere("#"c)
+        Assert.Equal("cancelletto", Trim(loSintesi.ing.Visualizza))
+        loSintesi = New SOLVILIN.SintesiVocale
+        loSintesi.Scrivi("volume")
+        Assert.Equal("volume", Trim(loSintesi.ing.Visualizza))
     End Sub
 
     <Fact>

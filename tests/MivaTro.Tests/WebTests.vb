@@ -31,6 +31,9 @@ Public Class WebTests
                           "linkvideoyoutube|#link#|/watch?v=Hc9wE3nFx7K|#secondi#|45",
                           "linkvideoyoutube|#link#|/watch?v=Ao4rN9gWe1Z|#secondi#|362"}, Risultati(loMenu, "pianoforte"))
             Assert.Equal({"linkvideoyoutube|#link#|/watch?v=Pz4dH9sKq1F|#secondi#|3723"}, Risultati(loMenu, "quattro stagioni"))
+            ' The page is read 128 bytes at a time: on this page a read ends inside the "è" of the title.
+            Assert.Equal({"linkvideoyoutube|#link#|/watch?v=Cz5tV3eMh8Q|#secondi#|435"}, Risultati(loMenu, "un caffè"))
+            Assert.Equal("Un caffè in città", loMenu.moForm(loMenu.miIndiceFormCorrente).TGVociMenuLettura(0))
         Finally
             loMenu.Dispose()
         End Try
@@ -62,5 +65,9 @@ Public Class WebTests
         Finally
             File.Delete(lsPlugin)
         End Try
+        ' A file the server does not have is not received: no empty file takes its place.
+        Dim lsNuovo As String = Path.Combine(Application.StartupPath, "_MivaTro.exe")
+        loInternet.DownloadFile("http://www.aggiornamenti.example/MivaTro/Manca.exe", lsNuovo, New PictureBox, True, True)
+        Assert.False(File.Exists(lsNuovo))
     End Sub
 End Class

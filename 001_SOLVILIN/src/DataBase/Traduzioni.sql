@@ -148,6 +148,7 @@ INSERT INTO VOCI (ID, DESCRIZIONEIT) VALUES
 ('nomedellalistagiaesistente', 'Esiste già una lista con questo nome.'),
 ('nomedituasceltalista', 'Un nome a tua scelta per la nuova lista'),
 ('nomelista', 'Nome della lista'),
+('nonestatacompletatalaricezionedelfile', 'Non è stata completata la ricezione del file'),
 ('noncisonoricercheyoutuberecenti', 'Non ci sono ricerche recenti in YouTube.'),
 ('noncisonovideoyoutubepreferiti', 'Non ci sono video YouTube preferiti.'),
 ('noncisonovideoyoutuberecenti', 'Non ci sono video YouTube recenti.'),
