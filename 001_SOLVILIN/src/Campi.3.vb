@@ -126,7 +126,12 @@ Partial Public Class Campi
                     If Not mbTabShiftPremuto Then
                         If Not mbNonLeggereCampo Then
                             If Trim(moTxtCampo(Index).Text) <> "" Then
-                                Me.SOLVILIN.TGSintesiVocale.Leggi(moTxtCampo(Index).Text, "", "", 0, 0, True)
+                                ' A password is read as asterisks, as above.
+                                If CDbl(msTipoValoriDiRitorno(Index)) <> 5 Then
+                                    Me.SOLVILIN.TGSintesiVocale.Leggi(moTxtCampo(Index).Text, "", "", 0, 0, True)
+                                Else
+                                    Me.SOLVILIN.TGSintesiVocale.Leggi(StrDup(Len(moTxtCampo(Index).Text), "*"), "", "", 0, 0, True)
+                                End If
                             Else
                                 Me.SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni("campovuoto"), "", "", 0, 0, True)
                             End If

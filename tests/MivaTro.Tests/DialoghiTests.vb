@@ -76,14 +76,17 @@ Public Class DialoghiTests
         loCampi.Aggiungi("Nascita:", Campi.Tipo.Data)
         loCampi.Aggiungi("Colore:", Campi.Tipo.Menu, 0, "", "", "0", False, loColori)
         loCampi.Aggiungi("Password:", Campi.Tipo.Password, 20)
-        Dim lsVoce As String
+        Dim lsVoce, lsRilascio As String
         Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama("Dati"),
                                            "=Anna Maria", "Tab", "=12.5", "Return", "=42", "Tab",
                                            "=7", "Tab", "1", "2", "Tab", "=1990", "Return",
-                                           "Down", "Return", "=segreto", New Action(Sub() lsVoce = Ingranditore(loCampi.SOLVILIN)), "Return")
+                                           "Down", "Return", "=segreto", New Action(Sub() lsVoce = Ingranditore(loCampi.SOLVILIN)),
+                                           "shift", New Action(Sub() lsRilascio = Ingranditore(loCampi.SOLVILIN)), "Return")
         Assert.Equal({"Anna Maria", "12,5", "42", "7/12/1990", "2", "segreto"}, loValori)
-        ' A password's characters are read and shown as "carattere", never as themselves.
+        ' A password's characters are read and shown as "carattere", never as themselves, and releasing
+        ' Shift reads it as asterisks.
         Assert.Equal("carattere", lsVoce)
+        Assert.Equal("*******", lsRilascio)
     End Sub
 
     <Fact>
