@@ -433,7 +433,9 @@ Partial Public Class Campi
             End If
 
             'Se sono in CODA (cioè il carattere corrente è l'ultimo carattere del campo)
-            If liPosizioneIniziale = 1 Then
+            ' A start of 1 is the end only after a step that was not past a space: after a space the
+            ' start is the space itself, and 1 is the space before a last word at offset 2, as in "a bc".
+            If liPosizioneIniziale = 1 And Not mbCrtlPremuto1 Then
                 'Prima di emettere il messaggio di FINE calcolo e poi assegno la LUNGHEZZA del campo alla proprietà posizioneresto
                 liPosizioneIniziale = Len(poTextBox.Text)
                 poTextBox.SelectionStart = liPosizioneIniziale
@@ -740,6 +742,7 @@ Partial Public Class Campi
                         Else
                             e.SuppressKeyPress = True
                         End If
+                        Exit Sub
 
                     Case Keys.Up
                         'Condizione: semtpre aggiuntativa (se ho le riserve non posso avetre solo un campo)
@@ -748,6 +751,7 @@ Partial Public Class Campi
                         Else
                             e.SuppressKeyPress = True
                         End If
+                        Exit Sub
 
                     Case Keys.Back
                         mbTextBoxGotFocus = False
@@ -817,6 +821,8 @@ Partial Public Class Campi
                             moTxtCampo(liIndex).Text = ""
                         End If
 
+                    Case Else
+                        Exit Sub
                 End Select
 
                 'Segnalo che ho raggiunto la LUNGHEZZA MASSIMA del campo
@@ -827,8 +833,8 @@ Partial Public Class Campi
 
                     ' This is checked before the key's character is added, so it fires once the
                     ' field is already full. With MaxLength 4 and "2024", another digit is refused
-                    ' and the message says 4 in place of #num#. Left, Right, Delete and Back exit
-                    ' earlier and never reach this.
+                    ' and the message says 4 in place of #num#. Only the keys that type a character
+                    ' reach this: every other key has left above.
                     SOLVILIN.TGSintesiVocale.Leggi(lsMsgToSay, "", "", 0, 0, True)
 
                     'Sopprimo il tasto premuto

@@ -150,6 +150,22 @@ Public Class DialoghiTests
     End Sub
 
     <Fact>
+    Public Sub CampiLeggeLUltimaParolaEDopoGiuIlCampoNuovo()
+        Dim loCampi As New Campi
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo, 4)
+        loCampi.Aggiungi("Eta:", Campi.Tipo.NumeroIntero, 3)
+        Dim lsParola, lsGiu As String
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           "=a bc", "Home", "ctrl+Right", "ctrl+Right", New Action(Sub() lsParola = Ingranditore(loCampi.SOLVILIN)),
+                                           "Down", New Action(Sub() lsGiu = Ingranditore(loCampi.SOLVILIN)), "=7", "Return")
+        Assert.Equal({"a bc", "7"}, loValori)
+        ' The second Ctrl+Right reads the last word, "bc", in the field shown whole.
+        Assert.Equal("a bc", lsParola)
+        ' Down from a full field moves on and reads the next field, with no word of the full one's limit.
+        Assert.Equal("Eta:", lsGiu)
+    End Sub
+
+    <Fact>
     Public Sub EscELeftAnnullano()
         Dim loCampi As New Campi
         loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
