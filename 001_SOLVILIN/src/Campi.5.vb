@@ -203,11 +203,15 @@ Partial Public Class Campi
                 End If
 
                 ' Mid past the end gives an empty string, which CChar turns into Chr(0), so 0
-                ' means there is no character there.
+                ' means there is no character there; Delete then stays in this box.
                 If Asc(cCarattereDaLeggere) = 0 Then
 
-                  'leggi il periodo successivo se c'è
-                  Me.moTxtCampoMese(iIndiceCampo).Focus()
+                  If e.KeyCode = Keys.Right Then
+
+                    'leggi il periodo successivo se c'è
+                    Me.moTxtCampoMese(iIndiceCampo).Focus()
+
+                  End If
 
                 Else
 
@@ -242,11 +246,16 @@ Partial Public Class Campi
 
             Else
 
-              ' With "12" and the cursor at 1 or 2, Right has nothing more to read in this box.
+              ' With "12" and the cursor at 1 or 2, Right has nothing more to read in this box; Delete
+              ' stays in it.
               If Len(Me.moTxtCampoGiorno(iIndiceCampo).Text) = Me.moTxtCampoGiorno(iIndiceCampo).SelectionStart + 1 Or Len(Me.moTxtCampoGiorno(iIndiceCampo).Text) = Me.moTxtCampoGiorno(iIndiceCampo).SelectionStart Then
 
-                'leggi il periodo successivo se c'è
-                Me.moTxtCampoMese(iIndiceCampo).Focus()
+                If e.KeyCode = Keys.Right Then
+
+                  'leggi il periodo successivo se c'è
+                  Me.moTxtCampoMese(iIndiceCampo).Focus()
+
+                End If
 
               Else
 

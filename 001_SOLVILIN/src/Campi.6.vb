@@ -68,10 +68,11 @@ Partial Public Class Campi
                     ElseIf lText1 = "12" Then
                         moTxtCampoMese(lTextBoxIndex).Text = "1"
                         lKeyCode = 50
-                    ElseIf lText1 > CStr(12) Then
+                    ElseIf lText1 <> "" Then
                         Me.SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni("meseerrato"), "", "", 0, 0, True)
-                        ' The old text goes back, then the error is spoken and the previous month
-                        ' is announced again.
+                        ' Any other number is no month. The old text goes back and the paste is
+                        ' suppressed, then the error is spoken and the previous month is announced again.
+                        e.SuppressKeyPress = True
                         moTxtCampoMese(lTextBoxIndex).Text = lText
                         mbTextBoxGotFocus = True
                         ' Blocks on the UI thread until WaitUntilDone returns True. This keeps the
@@ -129,7 +130,8 @@ Partial Public Class Campi
                                 moTxtCampoMese(lTextBoxIndex).Tag = DettaglioMese(moTxtCampoMese(lTextBoxIndex).Tag) & "|12"
                         End Select
 
-                        Me.SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni(lSelectedMese), "", "", 0, 0, True)
+                        ' An empty box had no month to announce again.
+                        If lSelectedMese <> "" Then Me.SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni(lSelectedMese), "", "", 0, 0, True)
                         Exit Sub
                     End If
                 End If

@@ -421,8 +421,9 @@ Partial Public Class Campi
         For liI = 0 To UBound(msTipoValoriDiRitorno)
 
             Select Case msTipoValoriDiRitorno(liI)
-                ' Dates are rebuilt as day/month/year from the month Tag. All three boxes blank
-                ' gives an empty string. A Tag without "|" leaves the earlier value untouched.
+                ' Dates are rebuilt as day/month/year from the month Tag. All three boxes blank,
+                ' or a day, month and year that make no date (as DataEstesa checks), give an empty
+                ' string. A Tag without "|" leaves the earlier value untouched.
                 Case CInt(Tipo.Data)
                     Dim lsMeseTag As String = moTxtCampoMese(liI).Tag
                     'gestione della non esistenza del carattere | mese non valido
@@ -438,6 +439,7 @@ Partial Public Class Campi
                         Else
                             msValoriDiRitorno(liI) = moTxtCampoGiorno(liI).Text &
                                                 "/" & lsMese & "/" & moTxtCampoAnno(liI).Text
+                            If Not IsDate(msValoriDiRitorno(liI)) Then msValoriDiRitorno(liI) = ""
                         End If
                     End If
                 Case CInt(Tipo.Testo), CInt(Tipo.Numero), CInt(Tipo.NumeroIntero), CInt(Tipo.Password)

@@ -149,6 +149,11 @@ Public Class DialoghiTests
         Assert.Equal({"Bea", "", "5/5/2001"}, loValori)
     End Sub
 
+    ''' <summary>The text boxes of a Campi form, in the order they were added.</summary>
+    Private Shared Function Caselle(poCampi As Campi) As List(Of TextBox)
+        Return poCampi.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().ToList()
+    End Function
+
     <Fact>
     Public Sub CampiLeggeLUltimaParolaEDopoGiuIlCampoNuovo()
         Dim loCampi As New Campi
@@ -163,6 +168,29 @@ Public Class DialoghiTests
         Assert.Equal("a bc", lsParola)
         ' Down from a full field moves on and reads the next field, with no word of the full one's limit.
         Assert.Equal("Eta:", lsGiu)
+    End Sub
+
+    <Fact>
+    Public Sub CampiCorreggeIlGiornoERifiutaMeseEDataImpossibili()
+        Dim loCampi As New Campi
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loCampi.Aggiungi("Data:", Campi.Tipo.Data)
+        Dim lsMese As String
+        ' Delete on the day's only or last digit stays in the day. A pasted 13 is refused and the month
+        ' stays empty, also while Ctrl is still held as the refusal is read.
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           "=13", "ctrl+c", "Tab", "=1", "Left", "Delete", "=15", "Left", "Delete", "=2", "Tab",
+                                           "keydown ctrl key v sleep 3 keyup ctrl", New Action(Sub() lsMese = Caselle(loCampi)(2).Text),
+                                           "3", "Tab", "=2001", "Tab")
+        Assert.Equal({"13", "12/3/2001"}, loValori)
+        Assert.Equal("", lsMese)
+        ' A 31st of February is no date, even when the form closes from the later field (here as the
+        ' date's warning takes the focus from it).
+        loCampi = New Campi
+        loCampi.Aggiungi("Data:", Campi.Tipo.Data)
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loValori = Durante(loCampi, Function() loCampi.Chiama(), "=31", "Tab", "2", "Tab", "=2001", "Tab")
+        Assert.Equal("", loValori(0))
     End Sub
 
     <Fact>
