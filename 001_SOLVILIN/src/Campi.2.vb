@@ -422,10 +422,12 @@ Partial Public Class Campi
                     ' This finds the rightmost input start among rows of the new field's type.
                     ' mfPosizioneSinistra = 0 means not yet set. The value is a member and is
                     ' never lowered here, so the column only moves right across calls. The width
-                    ' taken is that of the row that set it.
+                    ' taken is the one a text box has on the row that set it, as for text and menu
+                    ' rows: the day box's own would leave the rows moved onto the column two digits
+                    ' wide.
                     If moTxtCampoGiorno(j).Left > mfPosizioneSinistra Or mfPosizioneSinistra = 0 Then
                         mfPosizioneSinistra = moTxtCampoGiorno(j).Left
-                        mfLunghezzaTextBox = moTxtCampoGiorno(j).Width
+                        mfLunghezzaTextBox = Me.Width - 12 - 12 - moLblTitolo(j).Width - 12 - 12
                     End If
                 End If
             Else
@@ -497,9 +499,11 @@ Partial Public Class Campi
             Me.Height = MI_MAX_ALTEZZA_FORM
             moPannello.Height = Me.Height - 38
             moPannello.Width = Me.Width - 16
-            ' Only plain text rows are narrowed here. Date and menu rows keep their width.
+            ' Only plain text rows are narrowed here, and only when a text field is added, as then
+            ' they have just been laid out again; after a date or menu field they keep the width
+            ' narrowed before. Date and menu rows keep their width.
             For j = 0 To miIndiceCampo
-                If piTipo = Campi.Tipo.Data Then
+                If piTipo = Campi.Tipo.Data Or piTipo = Campi.Tipo.Menu Then
                 Else
                     If Not IsNothing(moTxtCampo(j)) Then
                         moTxtCampo(j).Width = moTxtCampo(j).Width - 16 ' tolgo 16 pixel per l'eventuale comparsa della barra di scorrimento verticale

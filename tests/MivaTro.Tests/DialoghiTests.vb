@@ -194,6 +194,32 @@ Public Class DialoghiTests
     End Sub
 
     <Fact>
+    Public Sub CampiAllineaIlTestoAllaDataEAggiungeUnMenuOltreLAltezzaMassima()
+        Dim loCampi As New Campi
+        Dim loColori As New ListBox
+        loColori.Items.AddRange({"Rosso|il rosso", "Verde|il verde"})
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loCampi.Aggiungi("Data di nascita:", Campi.Tipo.Data)
+        For liRiga = 1 To 12
+            loCampi.Aggiungi("Riga " & liRiga & ":", Campi.Tipo.Testo)
+        Next
+        loCampi.Aggiungi("Colore:", Campi.Tipo.Menu, 0, "", "", "1", False, loColori)
+        Dim liNome, liAnno As Integer
+        Dim lsColore As String
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           New Action(Sub()
+                                                          Dim loCaselle = Caselle(loCampi)
+                                                          liNome = loCaselle(0).Right
+                                                          liAnno = loCaselle(3).Right
+                                                          lsColore = loCaselle.Last().Text
+                                                      End Sub), "Escape")
+        Assert.Equal(15, loValori.Length)
+        ' The name box, moved onto the date's column, still reaches past the date's year.
+        Assert.True(liNome > liAnno, $"Nome ends at {liNome}, the year at {liAnno}.")
+        Assert.Equal("Verde", Trim(lsColore))
+    End Sub
+
+    <Fact>
     Public Sub EscELeftAnnullano()
         Dim loCampi As New Campi
         loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
