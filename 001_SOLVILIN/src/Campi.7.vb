@@ -443,14 +443,15 @@ Partial Public Class Campi
     Private Sub ListBoxLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim lnIndexCampo As Integer = Array.IndexOf(moLstMenu, sender)
 
+        ' Selects the item remembered at the last Enter, Right or Left before the menu text box is
+        ' filled from it. A value of -1 leaves the selection as it is.
+        If miMemIndexLstMenu(lnIndexCampo) > -1 Then moLstMenu(lnIndexCampo).SetSelected(miMemIndexLstMenu(lnIndexCampo), True)
+
         ' Stores the 1-based position of the chosen item as text: the third item (index 2) gives
         ' "3", and no selection (-1) gives "0".
         msValoriDiRitorno(lnIndexCampo) = CStr(moLstMenu(lnIndexCampo).SelectedIndex + 1)
         mbNoValorediRitorno = True
 
-        ' Selects the item remembered at the last Enter, Right or Left before the menu text box is
-        ' filled from it. A value of -1 leaves the selection as it is.
-        If miMemIndexLstMenu(lnIndexCampo) > -1 Then moLstMenu(lnIndexCampo).SetSelected(miMemIndexLstMenu(lnIndexCampo), True)
         moLstMenu(lnIndexCampo).Visible = False
         moTxtCampoMenu(lnIndexCampo).Text = Trim(CStr(moLstMenu(lnIndexCampo).SelectedItem))
         moTxtCampoMenu(lnIndexCampo).Visible = True
