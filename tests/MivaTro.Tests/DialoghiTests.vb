@@ -76,14 +76,17 @@ Public Class DialoghiTests
         loCampi.Aggiungi("Nascita:", Campi.Tipo.Data)
         loCampi.Aggiungi("Colore:", Campi.Tipo.Menu, 0, "", "", "0", False, loColori)
         loCampi.Aggiungi("Password:", Campi.Tipo.Password, 20)
-        Dim lsVoce As String
+        Dim lsVoce, lsRilascio As String
         Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama("Dati"),
                                            "=Anna Maria", "Tab", "=12.5", "Return", "=42", "Tab",
                                            "=7", "Tab", "1", "2", "Tab", "=1990", "Return",
-                                           "Down", "Return", "=segreto", New Action(Sub() lsVoce = Ingranditore(loCampi.SOLVILIN)), "Return")
+                                           "Down", "Return", "=segreto", New Action(Sub() lsVoce = Ingranditore(loCampi.SOLVILIN)),
+                                           "shift", New Action(Sub() lsRilascio = Ingranditore(loCampi.SOLVILIN)), "Return")
         Assert.Equal({"Anna Maria", "12,5", "42", "7/12/1990", "2", "segreto"}, loValori)
-        ' A password's characters are read and shown as "carattere", never as themselves.
+        ' A password's characters are read and shown as "carattere", never as themselves, and releasing
+        ' Shift reads it as asterisks.
         Assert.Equal("carattere", lsVoce)
+        Assert.Equal("*******", lsRilascio)
     End Sub
 
     <Fact>
@@ -152,6 +155,76 @@ Public Class DialoghiTests
                                            "Tab", "=5", "Tab", "=05", "Tab", "=2001", "Tab")
         ' Leaving Nome empty is refused and it gets the focus back; "Bea" is no number for Eta.
         Assert.Equal({"Bea", "", "5/5/2001"}, loValori)
+    End Sub
+
+    ''' <summary>The text boxes of a Campi form, in the order they were added.</summary>
+    Private Shared Function Caselle(poCampi As Campi) As List(Of TextBox)
+        Return poCampi.Controls.OfType(Of Panel)().Single().Controls.OfType(Of TextBox)().ToList()
+    End Function
+
+    <Fact>
+    Public Sub CampiLeggeLUltimaParolaEDopoGiuIlCampoNuovo()
+        Dim loCampi As New Campi
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo, 4)
+        loCampi.Aggiungi("Eta:", Campi.Tipo.NumeroIntero, 3)
+        Dim lsParola, lsGiu As String
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           "=a bc", "Home", "ctrl+Right", "ctrl+Right", New Action(Sub() lsParola = Ingranditore(loCampi.SOLVILIN)),
+                                           "Down", New Action(Sub() lsGiu = Ingranditore(loCampi.SOLVILIN)), "=7", "Return")
+        Assert.Equal({"a bc", "7"}, loValori)
+        ' The second Ctrl+Right reads the last word, "bc", in the field shown whole.
+        Assert.Equal("a bc", lsParola)
+        ' Down from a full field moves on and reads the next field, with no word of the full one's limit.
+        Assert.Equal("Eta:", lsGiu)
+    End Sub
+
+    <Fact>
+    Public Sub CampiCorreggeIlGiornoERifiutaMeseEDataImpossibili()
+        Dim loCampi As New Campi
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loCampi.Aggiungi("Data:", Campi.Tipo.Data)
+        Dim lsMese As String
+        ' Delete on the day's only or last digit stays in the day. A pasted 13 is refused and the month
+        ' stays empty, also while Ctrl is still held as the refusal is read.
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           "=13", "ctrl+c", "Tab", "=1", "Left", "Delete", "=15", "Left", "Delete", "=2", "Tab",
+                                           "keydown ctrl key v sleep 3 keyup ctrl", New Action(Sub() lsMese = Caselle(loCampi)(2).Text),
+                                           "3", "Tab", "=2001", "Tab")
+        Assert.Equal({"13", "12/3/2001"}, loValori)
+        Assert.Equal("", lsMese)
+        ' A 31st of February is no date, even when the form closes from the later field (here as the
+        ' date's warning takes the focus from it).
+        loCampi = New Campi
+        loCampi.Aggiungi("Data:", Campi.Tipo.Data)
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loValori = Durante(loCampi, Function() loCampi.Chiama(), "=31", "Tab", "2", "Tab", "=2001", "Tab")
+        Assert.Equal("", loValori(0))
+    End Sub
+
+    <Fact>
+    Public Sub CampiAllineaIlTestoAllaDataEAggiungeUnMenuOltreLAltezzaMassima()
+        Dim loCampi As New Campi
+        Dim loColori As New ListBox
+        loColori.Items.AddRange({"Rosso|il rosso", "Verde|il verde"})
+        loCampi.Aggiungi("Nome:", Campi.Tipo.Testo)
+        loCampi.Aggiungi("Data di nascita:", Campi.Tipo.Data)
+        For liRiga = 1 To 12
+            loCampi.Aggiungi("Riga " & liRiga & ":", Campi.Tipo.Testo)
+        Next
+        loCampi.Aggiungi("Colore:", Campi.Tipo.Menu, 0, "", "", "1", False, loColori)
+        Dim liNome, liAnno As Integer
+        Dim lsColore As String
+        Dim loValori() As String = Durante(loCampi, Function() loCampi.Chiama(),
+                                           New Action(Sub()
+                                                          Dim loCaselle = Caselle(loCampi)
+                                                          liNome = loCaselle(0).Right
+                                                          liAnno = loCaselle(3).Right
+                                                          lsColore = loCaselle.Last().Text
+                                                      End Sub), "Escape")
+        Assert.Equal(15, loValori.Length)
+        ' The name box, moved onto the date's column, still reaches past the date's year.
+        Assert.True(liNome > liAnno, $"Nome ends at {liNome}, the year at {liAnno}.")
+        Assert.Equal("Verde", Trim(lsColore))
     End Sub
 
     <Fact>
