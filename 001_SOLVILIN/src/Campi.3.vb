@@ -427,8 +427,8 @@ Partial Public Class Campi
             If bTrovato Then Exit For
         Next
         ' Decimal fields never read words, because "," and "." are separators and would read the
-        ' number at every decimal mark.
-        If CDbl(msTipoValoriDiRitorno(Index)) = 1 Then bTrovato = False
+        ' number at every decimal mark. A password's words are never read either.
+        If CDbl(msTipoValoriDiRitorno(Index)) = 1 Or CDbl(msTipoValoriDiRitorno(Index)) = 5 Then bTrovato = False
         If Me.SOLVILIN.TGLeggiParole = True And bTrovato Then
             bTrovato = False
             NextPos = 0
