@@ -1661,7 +1661,7 @@ LeggiMenuDimensioni:
                 If laSelezione(0) <> "" Then
                     If InStr(Trim(laSelezione(0)), "v=") > 0 And Len(Trim(laSelezione(0))) >= 13 Then
                         lnPosizioneMenu = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
-                        msIdVideoYoutube = Mid(laSelezione(0), Len(laSelezione(0)) - 10, 11)
+                        msIdVideoYoutube = Mid(Trim(laSelezione(0)), InStr(Trim(laSelezione(0)), "v=") + 2, 11)
                         mbtYoutubeState = 9
                         If YoutubeLanciaVideo() Then tmrYoutubeState.Enabled = True
                         If moForm(miIndiceFormCorrente).TGVociMenu(0).ToString <> "ricerca" Then lnPosizioneMenu -= 1

@@ -69,8 +69,8 @@ Partial Public Class MenuPrincipale
 
             mbHeightAutofit = True
             For x = 0 To UBound(moForm)
-                For i = 0 To UBound(moForm(miIndiceFormCorrente).TGMenu)
-                    moForm(miIndiceFormCorrente).TGMenu(i).Font = New Font("Microsoft Sans Serif", CSng(lasLinee(1)), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+                For i = 0 To UBound(moForm(x).TGMenu)
+                    moForm(x).TGMenu(i).Font = New Font("Microsoft Sans Serif", CSng(lasLinee(1)), FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
                 Next
             Next
 
@@ -139,8 +139,8 @@ Partial Public Class MenuPrincipale
 
 
             For x = 0 To UBound(moForm)
-                For i = 0 To UBound(moForm(miIndiceFormCorrente).TGMenu)
-                    moForm(miIndiceFormCorrente).TGMenu(i).ForeColor = SOLVILIN.ConvertiColore(lasLinee(1))
+                For i = 0 To UBound(moForm(x).TGMenu)
+                    moForm(x).TGMenu(i).ForeColor = SOLVILIN.ConvertiColore(lasLinee(1))
                 Next
             Next
 
@@ -175,8 +175,8 @@ Partial Public Class MenuPrincipale
 
 
             For x = 0 To UBound(moForm)
-                For i = 0 To UBound(moForm(miIndiceFormCorrente).TGMenu)
-                    moForm(miIndiceFormCorrente).TGMenu(i).BackColor = SOLVILIN.ConvertiColore(lasLinee(1))
+                For i = 0 To UBound(moForm(x).TGMenu)
+                    moForm(x).TGMenu(i).BackColor = SOLVILIN.ConvertiColore(lasLinee(1))
                 Next
             Next
 
@@ -258,12 +258,13 @@ Partial Public Class MenuPrincipale
         On Error Resume Next
         lrResponse = lrRequst.GetResponse
 
-        For i = 0 To lrResponse.Headers.Count
+        For i = 0 To lrResponse.Headers.Count - 1
             If lrResponse.Headers.Keys(i) = "Last-Modified" Then
                 mdtDataRemoteExe = lrResponse.Headers(i)
                 Exit For
             End If
         Next
+        lrResponse.Close()
 
         mdtDataLocalExe = System.IO.File.GetLastWriteTime(Me.SOLVILIN.PathPrincipale + "\MivaTro.exe")
 

@@ -364,6 +364,10 @@ Frammento:
                             Next
                         End If
                         TGDataBase.ChiudiConnessione()
+                        If listeDataSet.Tables("YoutubeListeVideo").Rows.Count = 0 Then
+                            MessaggeBoxMivaTro("lalistaevuota", False, "", "")
+                            Exit Select
+                        End If
 
                         miVociMenuYoutubeSelezionate = 0
                         ' faccio partire il video
@@ -620,7 +624,7 @@ SceltaOrdinamentoLista:
                         obj2.SOLVILIN.TGSintesiVocale.ing.ColoreCaratteri(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelleLettereIngranditore))
                         obj2.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                         moPictureBoxIngranditore.Controls.Add(obj2.SOLVILIN.TGSintesiVocale.ing)
-                        ingranditore = obj.SOLVILIN.TGSintesiVocale.ing
+                        ingranditore = obj2.SOLVILIN.TGSintesiVocale.ing
                         Dim stArraySposta() As String
                         Select Case lVideo
                             Case 0
@@ -644,15 +648,15 @@ SceltaOrdinamentoLista:
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus  ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
                         ' gestione ingranditore "separato" nello script della menudialog
-                        moPictureBoxIngranditore.Controls.Remove(obj.SOLVILIN.TGSintesiVocale.ing)
+                        moPictureBoxIngranditore.Controls.Remove(obj2.SOLVILIN.TGSintesiVocale.ing)
                         moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         ResizeOggetti()
 
                         mbRiordinaListe = True
-                        Select Case lVideo
-                            Case -1 ' escape
-                                mbRiordinaListe = False
+                        Select Case If(lSposta = -1, -1, lVideo)
+                            Case -1 ' escape: the video stays where it was, and the order made so far stays
+                                mbRiordinaListe = mbSalvaModifiche
                             Case 0
                                 Select Case lSposta
                                     Case 0
@@ -663,12 +667,12 @@ SceltaOrdinamentoLista:
                                         stListeOrdiname(lVideo + 1) = stListeOrdiname(lVideo)
                                         stListeOrdiname(lVideo) = stSplitScambio
                                     Case 1
-                                        stSplitScambio = stListe(UBound(stListe))
-                                        stListe(UBound(stListe)) = stListe(lVideo)
-                                        stListe(lVideo) = stSplitScambio
-                                        stSplitScambio = stListeOrdiname(UBound(stListe))
-                                        stListeOrdiname(UBound(stListe)) = stListeOrdiname(lVideo)
-                                        stListeOrdiname(lVideo) = stSplitScambio
+                                        stSplitScambio = stListe(lVideo)
+                                        Array.Copy(stListe, lVideo + 1, stListe, lVideo, UBound(stListe) - lVideo)
+                                        stListe(UBound(stListe)) = stSplitScambio
+                                        stSplitScambio = stListeOrdiname(lVideo)
+                                        Array.Copy(stListeOrdiname, lVideo + 1, stListeOrdiname, lVideo, UBound(stListe) - lVideo)
+                                        stListeOrdiname(UBound(stListe)) = stSplitScambio
                                 End Select
                                 mbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
@@ -682,12 +686,12 @@ SceltaOrdinamentoLista:
                                         stListeOrdiname(lVideo - 1) = stListeOrdiname(lVideo)
                                         stListeOrdiname(lVideo) = stSplitScambio
                                     Case 1
-                                        stSplitScambio = stListe(0)
-                                        stListe(0) = stListe(lVideo)
-                                        stListe(lVideo) = stSplitScambio
-                                        stSplitScambio = stListeOrdiname(0)
-                                        stListeOrdiname(0) = stListeOrdiname(lVideo)
-                                        stListeOrdiname(lVideo) = stSplitScambio
+                                        stSplitScambio = stListe(lVideo)
+                                        Array.Copy(stListe, 0, stListe, 1, lVideo)
+                                        stListe(0) = stSplitScambio
+                                        stSplitScambio = stListeOrdiname(lVideo)
+                                        Array.Copy(stListeOrdiname, 0, stListeOrdiname, 1, lVideo)
+                                        stListeOrdiname(0) = stSplitScambio
                                 End Select
                                 mbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
@@ -708,19 +712,19 @@ SceltaOrdinamentoLista:
                                         stListeOrdiname(lVideo + 1) = stListeOrdiname(lVideo)
                                         stListeOrdiname(lVideo) = stSplitScambio
                                     Case 2
-                                        stSplitScambio = stListe(0)
-                                        stListe(0) = stListe(lVideo)
-                                        stListe(lVideo) = stSplitScambio
-                                        stSplitScambio = stListeOrdiname(0)
-                                        stListeOrdiname(0) = stListeOrdiname(lVideo)
-                                        stListeOrdiname(lVideo) = stSplitScambio
+                                        stSplitScambio = stListe(lVideo)
+                                        Array.Copy(stListe, 0, stListe, 1, lVideo)
+                                        stListe(0) = stSplitScambio
+                                        stSplitScambio = stListeOrdiname(lVideo)
+                                        Array.Copy(stListeOrdiname, 0, stListeOrdiname, 1, lVideo)
+                                        stListeOrdiname(0) = stSplitScambio
                                     Case 3
-                                        stSplitScambio = stListe(UBound(stListe))
-                                        stListe(UBound(stListe)) = stListe(lVideo)
-                                        stListe(lVideo) = stSplitScambio
-                                        stSplitScambio = stListeOrdiname(UBound(stListe))
-                                        stListeOrdiname(UBound(stListe)) = stListeOrdiname(lVideo)
-                                        stListeOrdiname(lVideo) = stSplitScambio
+                                        stSplitScambio = stListe(lVideo)
+                                        Array.Copy(stListe, lVideo + 1, stListe, lVideo, UBound(stListe) - lVideo)
+                                        stListe(UBound(stListe)) = stSplitScambio
+                                        stSplitScambio = stListeOrdiname(lVideo)
+                                        Array.Copy(stListeOrdiname, lVideo + 1, stListeOrdiname, lVideo, UBound(stListe) - lVideo)
+                                        stListeOrdiname(UBound(stListe)) = stSplitScambio
                                 End Select
                                 mbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
@@ -863,6 +867,7 @@ SceltaOrdinamentoLista:
                                 End Select
                             Else
                                 Me.Dispose()
+                                Exit Sub
                             End If
                         Else
                             ' levo estiti ingranditore che verrano sostituiti dal menu precedente se dipende ad esempio da una lista

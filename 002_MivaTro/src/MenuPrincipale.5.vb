@@ -250,7 +250,7 @@ Partial Public Class MenuPrincipale
 
         Dim loInternet As New Global.SOLVILIN.Internet
 
-        lsPaginaHttp = "https://www.youtube.com/results?search_query=" & psParolaChiave & "&page=" & 1
+        lsPaginaHttp = "https://www.youtube.com/results?search_query=" & WebUtility.UrlEncode(psParolaChiave) & "&page=" & 1
 
         lsSQL = loInternet.CodicePaginaHTML(lsPaginaHttp)
         ' On this value from CodicePaginaHTML only a message is shown, and no menu is created.

@@ -35,9 +35,9 @@ Partial Public Class MenuPrincipale
         lHtmlElement = moDocumentoHTML.GetElementById("titlevideo")
         msYoutubeTitle = lHtmlElement.GetAttribute("value").ToString
         lHtmlElement = moDocumentoHTML.GetElementById("duration")
-        ' The dot is swapped for a comma so a fractional duration parses as a decimal under a
-        ' comma-decimal culture. CInt then rounds half to even, so 212,5 becomes 212.
-        miSecondiVideoYoutube = CInt(Replace(lHtmlElement.GetAttribute("value").ToString, ".", ","))
+        ' The page writes a fractional duration with a dot, read as the decimal separator whatever
+        ' the culture. CInt then rounds half to even, so 212.5 becomes 212.
+        miSecondiVideoYoutube = CInt(Double.Parse(lHtmlElement.GetAttribute("value").ToString, Globalization.CultureInfo.InvariantCulture))
 
         Select Case mbtYoutubeState
             Case 1
@@ -258,9 +258,12 @@ Exit_Tick:
             moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
             moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Visible = True
             moForm(miIndiceFormCorrente).LeggiMenu()
+            ' The timer is stopped while the loop pumps messages, so the tick can't rebuild the menu read below.
+            tmrYoutubeState.Enabled = False
             Do
                 Windows.Forms.Application.DoEvents()
             Loop Until moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
+            tmrYoutubeState.Enabled = True
             Dim liIndice As Integer
             Dim lsYoutubeState As String
             liIndice = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex

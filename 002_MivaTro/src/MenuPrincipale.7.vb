@@ -190,6 +190,7 @@ Partial Public Class MenuPrincipale
                     Exit For
                 End If
             Next
+            oBrowser.Dispose()
             ' If no usable anchor was found, the method ends without saving anything or announcing
             ' anything.
             If sURL <> "" Then

@@ -75,6 +75,7 @@ Partial Public Class MenuPrincipale
             mbDuplica = True
 
         Else
+            TGDataBase.ChiudiConnessione()
             MessaggeBoxMivaTro("noncisonovideoyoutubepreferiti")
         End If
     End Sub
@@ -180,6 +181,7 @@ Partial Public Class MenuPrincipale
             End If
 
         Else
+            TGDataBase.ChiudiConnessione()
             MessaggeBoxMivaTro("noncisonovideoyoutuberecenti")
         End If
 
@@ -251,6 +253,7 @@ Partial Public Class MenuPrincipale
             End If
 
         Else
+            TGDataBase.ChiudiConnessione()
             MessaggeBoxMivaTro("noncisonoricercheyoutuberecenti")
         End If
 

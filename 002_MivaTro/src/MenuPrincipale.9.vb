@@ -57,7 +57,7 @@ Partial Public Class MenuPrincipale
 
     ''' <summary>
     ''' Picks random source indexes until every slot is filled. A pick of an already-used index
-    ''' copies "", which leaves the slot free, so the loop simply tries again.
+    ''' copies Nothing, which leaves the slot free, so the loop simply tries again.
     ''' </summary>
     Private Sub RandomizeArray(ByRef psArray() As String)
 
@@ -71,7 +71,7 @@ Partial Public Class MenuPrincipale
         ReDim sRandomedArray(UBound(psArray))
 
         For lCont As Integer = 0 To UBound(sRandomedArray)
-            sRandomedArray(lCont) = ""
+            sRandomedArray(lCont) = Nothing
         Next
 
         bInserito = True
@@ -81,17 +81,17 @@ Partial Public Class MenuPrincipale
             iResult = lRnd.Next(0, UBound(sRandomedArray) + 1)
 
             For lCont As Integer = 0 To UBound(sRandomedArray)
-                If sRandomedArray(lCont) = "" Then
+                If sRandomedArray(lCont) Is Nothing Then
                     bInserito = True
                     sRandomedArray(lCont) = psArray(iResult)
-                    psArray(iResult) = ""
+                    psArray(iResult) = Nothing
                     Exit For
                 End If
             Next
         Loop
 
         ' ByRef lets the shuffled copy replace the caller's array. The original array is left with
-        ' blanks.
+        ' Nothing in each entry.
         psArray = sRandomedArray
 
     End Sub

@@ -249,6 +249,36 @@ Public Class ConfigurazioneTests
         End Try
     End Sub
 
+    ''' <summary>With a second menu window open, the menus' size and colours are shown at once in both windows.</summary>
+    <Fact>
+    Public Sub AnteprimaDeiMenuInOgniFinestra()
+        Dim loMenu = Programma.Avvia()
+        Try
+            ' Shift held down while Enter is pressed on Schermo opens it in a new window.
+            Apri(loMenu, "configurazione")
+            Sposta(loMenu, Array.IndexOf(loMenu.moForm(0).TGVociMenu, "schermo"))
+            Programma.Premi("keydown shift sleep 0.5 key Return sleep 0.5 keyup shift")
+            Assert.Equal(2, loMenu.moForm.Length)
+            Dim loListe = Function() loMenu.moForm.SelectMany(Function(loForm) loForm.TGMenu).ToArray()
+            Apri(loMenu, "caratteriordinari", "grandezzaordinari")
+            Dim liGrandezza = CInt(Riga("SCHERMO", "DIMENSIONECARATTERIORDINARI")) + 3
+            Sposta(loMenu, liGrandezza - 6)
+            Assert.All(loListe(), Sub(loLista) Assert.Equal(liGrandezza, loLista.Font.Size))
+            Programma.Premi("Escape")
+            For Each lsColore In {"coloredellelettereordinari", "coloredellosfondoordinari"}
+                Apri(loMenu, "coloriordinari", lsColore)
+                Dim laVoci = loMenu.moForm(loMenu.miIndiceFormCorrente).TGVociMenu
+                Dim liNuovo = (Programma.MenuCorrente(loMenu).SelectedIndex + 3) Mod 27
+                Sposta(loMenu, liNuovo)
+                Dim liArgb = New SOLVILIN.SOLVILIN().ConvertiColore(Split(laVoci(liNuovo), "|")(1)).ToArgb
+                Assert.All(loListe(), Sub(loLista) Assert.Equal(liArgb, If(lsColore = "coloredellosfondoordinari", loLista.BackColor, loLista.ForeColor).ToArgb))
+                Programma.Premi("Escape", "Escape")
+            Next
+        Finally
+            loMenu.Dispose()
+        End Try
+    End Sub
+
     Private Declare Function XOpenDisplay Lib "libX11" (ByVal psNome As IntPtr) As IntPtr
     Private Declare Function XCloseDisplay Lib "libX11" (ByVal poDisplay As IntPtr) As Integer
     Private Declare Function XDefaultRootWindow Lib "libX11" (ByVal poDisplay As IntPtr) As IntPtr

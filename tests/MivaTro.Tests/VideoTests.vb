@@ -173,13 +173,18 @@ Public Class VideoTests
             Assert.Null(Player(loMenu))
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
 
-            ' The id is the address's last eleven characters.
+            ' The id is the eleven characters after "v=".
             Programma.Premi("Return", "=https://www.youtube.com/watch?v=kQ3vR8mZt2A", "Return")
             Assert.NotNull(Player(loMenu))
             Assert.Equal("youtube", Programma.MenuCorrente(loMenu).Tag)
             ApriAscolto(loMenu)
             Programma.Premi("Up", "Up", "Up", "Up", "Return sleep 3")
             Assert.Equal("kQ3vR8mZt2A", Dati("Select IDVIDEO From YOUTUBEPREFERITI").Single())
+            ' Parameters after the id are no part of it. (The listening menu is left on its first item, where it opens next.)
+            Programma.Premi("Home", "Escape", "Home", "Down", "Return", "=https://www.youtube.com/watch?v=Gv8kU2yDp6P&t=42s", "Return")
+            ApriAscolto(loMenu)
+            Programma.Premi("Up", "Up", "Up", "Up", "Return sleep 3")
+            Assert.Equal({"Gv8kU2yDp6P", "kQ3vR8mZt2A"}, Dati("Select IDVIDEO From YOUTUBEPREFERITI Order By IDVIDEO"))
         Finally
             loMenu.Dispose()
         End Try
@@ -246,8 +251,9 @@ Public Class VideoTests
         Try
             Esegui("Delete From YOUTUBELISTE")
             Lista("Viaggio", masVideo.Take(2).ToArray())
+            Lista("Vuota")
             Programma.Premi("Home", "Down", "Down", "Down", "Down", "Down", "Return")
-            Assert.Equal({"Viaggio"}, Titoli(loMenu))
+            Assert.Equal({"Viaggio", "Vuota"}, Titoli(loMenu))
             Programma.Premi("Return", "Home", "Return")
             Assert.Equal("youtubelisteelenco", Programma.MenuCorrente(loMenu).Tag)
             ' The whole list is chosen in its order, and the first video starts.
@@ -256,8 +262,13 @@ Public Class VideoTests
             Assert.NotNull(Player(loMenu))
 
             Programma.Premi("Down", "Down", "Return", "End", "Return", "Return sleep 4")
-            Assert.Empty(Dati("Select NOMELISTA From YOUTUBELISTE"))
+            Assert.Equal({"Vuota"}, Dati("Select NOMELISTA From YOUTUBELISTE"))
             Assert.Empty(Dati("Select IDVIDEO From YOUTUBELISTEVIDEO"))
+
+            ' The whole of the empty list left: a box says it is empty, and nothing of the list listened to before starts again.
+            Assert.Equal({"Vuota"}, Titoli(loMenu))
+            Assert.Single(Programma.Premi("Return", "Home", "Return", "?", "."))
+            Assert.Equal("youtubelisteelenco", Programma.MenuCorrente(loMenu).Tag)
         Finally
             loMenu.Dispose()
         End Try
@@ -290,10 +301,14 @@ Public Class VideoTests
         Try
             Esegui("Delete From YOUTUBELISTE", "Delete From YOUTUBELISTEVIDEO")
             Lista("Viaggio", masVideo)
-            ' Ordering: the first video, "to the end" (it changes place with the last); Esc, Yes: saved.
-            Programma.Premi(Gestione(0).Concat({"Return", "?", "Return", "?", "Down", "Return", "?", "Escape", "?", "Return", "?", "."}).ToArray())
+            ' Ordering: the first video "to the end", then the one now in the middle "to the start"; Esc, Yes: saved.
+            Programma.Premi(Gestione(0).Concat({"Return", "?", "Return", "?", "Down", "Return", "?", "Down", "Return", "?", "Down", "Down", "Return", "?",
+                                                "Escape", "?", "Return", "?", "."}).ToArray())
             Assert.Equal({"Pz4dH9sKq1F|0", "Gv8kU2yDp6P|1", "Rj5sM1tQa4N|2"}, Dati("Select IDVIDEO, NRORDINE From YOUTUBELISTEVIDEO Order By NRORDINE"))
             Assert.Equal("gestionelista", Programma.MenuCorrente(loMenu).Tag)
+            ' The dialogs' magnifiers have gone: the window's own is the only one shown.
+            Dim loIngranditore = loMenu.moForm(loMenu.miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
+            Assert.Equal({loIngranditore}, loIngranditore.Parent.Controls.Cast(Of Control))
         Finally
             loMenu.Dispose()
         End Try
