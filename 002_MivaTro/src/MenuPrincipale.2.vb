@@ -97,6 +97,9 @@ Partial Public Class MenuPrincipale
         Dim lnPosizione As Byte
         Dim loGraphics As System.Drawing.Graphics
         Dim loTimeSpan As TimeSpan
+        ' The window whose item was chosen: the current one, or the one left when Shift+Enter has just
+        ' opened a window, still without menus, for the item's menu.
+        Dim liFormVoce As Integer = If(IsNothing(moForm(miIndiceFormCorrente).TGMenu), miIndiceFormIngranditoreRemove, miIndiceFormCorrente)
 
         If InStr(psIdMenu, "youtubeliste|#lista#|") > 0 Then laVoci = Split(psIdMenu, "|#lista#|") : psIdMenu = laVoci(0) & "elenco" : msTitoloExtra = laVoci(1)
 
@@ -1022,7 +1025,7 @@ CaricaMenu:
                 Else
                     moForm(miIndiceFormCorrente).Text = TGStringhe.Traduzioni("menu")
                 End If
-                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(miIndiceFormCorrente).TGVociMenuLettura(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
+                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(liFormVoce).TGVociMenuLettura(moForm(liFormVoce).TGMenu(UBound(moForm(liFormVoce).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
                 For lnI = 1 To 20
                     moForm(miIndiceFormCorrente).AggiungiVoceMenu(lnI, psIdMenu & "|" & lnI, "", Nothing, False)
                 Next
@@ -1270,7 +1273,7 @@ CaricaMenu:
                 Else
                     moForm(miIndiceFormCorrente).Text = TGStringhe.Traduzioni("menu")
                 End If
-                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(miIndiceFormCorrente).TGVociMenuLettura(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
+                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(liFormVoce).TGVociMenuLettura(moForm(liFormVoce).TGMenu(UBound(moForm(liFormVoce).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
                 For lnI = 6 To lnNumeroMenu
                     moForm(miIndiceFormCorrente).AggiungiVoceMenu(lnI, psIdMenu & "|" & lnI, "", Nothing, False)
                 Next
@@ -1394,7 +1397,7 @@ LeggiMenuDimensioni:
                 Else
                     moForm(miIndiceFormCorrente).Text = TGStringhe.Traduzioni("menu")
                 End If
-                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(miIndiceFormCorrente).TGVociMenuLettura(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
+                moForm(miIndiceFormCorrente).CreaMenu(psIdMenu, moForm(liFormVoce).TGVociMenuLettura(moForm(liFormVoce).TGMenu(UBound(moForm(liFormVoce).TGMenu)).SelectedIndex).ToString, "MenuPrincipale", False, "")
                 moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("bianco"), psIdMenu & "|" & "bianco", "", Nothing, False)
                 moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("grigiochiaro"), psIdMenu & "|" & "grigiochiaro", "", Nothing, False)
                 moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("grigio"), psIdMenu & "|" & "grigio", "", Nothing, False)

@@ -274,6 +274,12 @@ Public Class ConfigurazioneTests
                 Assert.All(loListe(), Sub(loLista) Assert.Equal(liArgb, If(lsColore = "coloredellosfondoordinari", loLista.BackColor, loLista.ForeColor).ToArgb))
                 Programma.Premi("Escape", "Escape")
             Next
+            ' Shift+Enter on a colour opens its menu in a window of its own, named after the item.
+            Apri(loMenu, "coloriordinari")
+            Sposta(loMenu, Array.IndexOf(loMenu.moForm(loMenu.miIndiceFormCorrente).TGVociMenu, "coloredellosfondoordinari"))
+            Programma.Premi("keydown shift sleep 0.5 key Return sleep 0.5 keyup shift")
+            Assert.Equal(3, loMenu.moForm.Length)
+            Assert.Equal("Colore dello sfondo dei menu", loMenu.moForm(2).TGNomeMenu(0).Tag)
         Finally
             loMenu.Dispose()
         End Try
