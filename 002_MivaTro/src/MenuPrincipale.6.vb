@@ -258,12 +258,14 @@ Exit_Tick:
             moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Focus()
             moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Visible = True
             moForm(miIndiceFormCorrente).LeggiMenu()
-            ' The timer is stopped while the loop pumps messages, so the tick can't rebuild the menu read below.
+            ' The timer is stopped while the loop pumps messages, so the tick can't rebuild the menu read
+            ' below, and then runs again as it did.
+            Dim lbTimer As Boolean = tmrYoutubeState.Enabled
             tmrYoutubeState.Enabled = False
             Do
                 Windows.Forms.Application.DoEvents()
             Loop Until moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
-            tmrYoutubeState.Enabled = True
+            tmrYoutubeState.Enabled = lbTimer
             Dim liIndice As Integer
             Dim lsYoutubeState As String
             liIndice = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
