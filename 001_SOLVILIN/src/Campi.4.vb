@@ -761,7 +761,7 @@ Partial Public Class Campi
                         If moTxtCampo(liIndex).SelectionStart > 1 Then
                             liCarattere = moTxtCampo(liIndex).SelectionStart - 1
                             lcCarattere = Mid(moTxtCampo(liIndex).Text, liCarattere, 1)
-                            SOLVILIN.TGSintesiVocale.LeggiCarattere(lcCarattere, moTxtCampo(liIndex).Text, liCarattere, 1, True)
+                            SOLVILIN.TGSintesiVocale.LeggiCarattere(lcCarattere, moTxtCampo(liIndex).Text, liCarattere - 1, 1, True)
                         Else
                             If Len(moTxtCampo(liIndex).Text) > 1 Then
                                 mbPrimoCarattere = False

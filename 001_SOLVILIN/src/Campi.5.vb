@@ -310,7 +310,7 @@ Partial Public Class Campi
               ' at 3, "3" goes and "2" is spoken.
               cCarattere2 = CChar(Mid(Me.moTxtCampoGiorno(iIndiceCampo).Text, iPosizioneCursore, 1))
 
-              Me.SOLVILIN.TGSintesiVocale.LeggiCarattere(cCarattere2, Me.moTxtCampoGiorno(iIndiceCampo).Text, iPosizioneCursore, 1, True)
+              Me.SOLVILIN.TGSintesiVocale.LeggiCarattere(cCarattere2, Me.moTxtCampoGiorno(iIndiceCampo).Text, iPosizioneCursore - 1, 1, True)
 
             ElseIf Len(Me.moTxtCampoGiorno(iIndiceCampo).Text) > 1 Then
 

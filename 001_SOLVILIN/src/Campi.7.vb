@@ -129,7 +129,7 @@ Partial Public Class Campi
                 If moTxtCampoAnno(lnIndexCampo).SelectionStart > 1 Then
                     liResult = moTxtCampoAnno(lnIndexCampo).SelectionStart - 1
                     PrevChar = CChar(Mid(moTxtCampoAnno(lnIndexCampo).Text, liResult, 1))
-                    SOLVILIN.TGSintesiVocale.LeggiCarattere(PrevChar, moTxtCampoAnno(lnIndexCampo).Text, liResult, 1, True)
+                    SOLVILIN.TGSintesiVocale.LeggiCarattere(PrevChar, moTxtCampoAnno(lnIndexCampo).Text, liResult - 1, 1, True)
                 Else
                     ' At the start of a field longer than one character, "iniziocampo" is spoken
                     ' and the first-Right behaviour is reset.

@@ -899,6 +899,8 @@ CaricaMenu:
 
                 If Not pbSovrascrivi Then
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                    RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                    RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                     AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
@@ -966,6 +968,8 @@ CaricaMenu:
                 TGDataBase.ChiudiConnessione()
 
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                 AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
@@ -1727,6 +1731,8 @@ LeggiMenuDimensioni:
                         moForm(miIndiceFormCorrente).AggiungiVoceMenu(loDataSetVoci.Tables("YoutubeListe").Rows(lnI)(0).ToString, "youtubeliste" & "|#lista#|" & loDataSetVoci.Tables("YoutubeListe").Rows(lnI)(0).ToString, "", Nothing, False)
                     Next
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                    RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                    RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                     AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
@@ -1769,6 +1775,8 @@ LeggiMenuDimensioni:
                                                 & "|#secondi#|" & loDataSetVoci.Tables("YoutubeListeVideo").Rows(lnI)(2), TGStringhe.ConvertiTempoInStringa(loTimeSpan.ToString), Nothing, False)
                     Next
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                    RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                    RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                     AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                     AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick

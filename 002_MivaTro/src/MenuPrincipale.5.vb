@@ -337,6 +337,8 @@ Partial Public Class MenuPrincipale
 
             ' Handlers go on the last list, which is the menu CreaMenu has just built.
             AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+            RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+            RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
             AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
             AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
             AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick

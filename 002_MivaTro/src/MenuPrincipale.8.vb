@@ -52,6 +52,8 @@ Partial Public Class MenuPrincipale
             ' UBound picks the last list in TGMenu, which is the one CreaMenu has just added. The
             ' handlers, the selection and the item parent all refer to it.
             AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+            RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+            RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
             AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
             AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
             AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
@@ -150,6 +152,8 @@ Partial Public Class MenuPrincipale
 
             If Not pbSovrascrivi Then
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                 AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
@@ -226,6 +230,8 @@ Partial Public Class MenuPrincipale
 
             If Not pbSovrascrivi Then
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).KeyUp, AddressOf MenuKeyUp
+                RemoveHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
+                RemoveHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).Activated, AddressOf FormActivated
                 AddHandler moForm(miIndiceFormCorrente).LostFocus, AddressOf FormLostFocus
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Click, AddressOf MenuClick
