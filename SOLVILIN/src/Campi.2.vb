@@ -22,21 +22,6 @@ Partial Public Class Campi
         Dim i, j As Integer
         Dim lgGraphics As Drawing.Graphics
         Dim lsMenu() As String
-        Dim loColore As Color
-        Dim liTipo As Tipo
-        Dim liGiorniAnno As Integer
-        Dim loGiorno As SizeF
-        Dim loMese As SizeF
-        Dim lgGiorno As SizeF
-        Dim lgMese As SizeF
-        Dim lgAnno As SizeF
-        Dim lgGiornoLabel As SizeF
-        Dim lgMeseLabel As SizeF
-        Dim lgAnnoLabel As SizeF
-        Dim liIndiceFinoA As Integer
-        Dim liIndiceDa As Integer
-        Dim loSizeAltezzaMax As Size
-        Dim loSizeAltezza As Size
         Dim liTopPosizionamento As Integer
         ' On the first call the index starts at -1, so the increment below gives the first field
         ' index 0.
@@ -87,7 +72,7 @@ Partial Public Class Campi
         msTipoValoriDiRitorno(miIndiceCampo) = piTipo ' Necessario generico per index
 
         Select Case piTipo
-            Case Campi.Tipo.Testo, Campi.Tipo.Password, Campi.Tipo.Numerico, Campi.Tipo.assente
+            Case Campi.Tipo.Testo, Campi.Tipo.Password, Campi.Tipo.Numero, Campi.Tipo.NumeroIntero
                 ReDim Preserve moTxtCampo(miIndiceCampo)
                 moTxtCampo(miIndiceCampo) = New TextBox
                 moPannello.Controls.Add(moTxtCampo(miIndiceCampo))
@@ -320,8 +305,6 @@ Partial Public Class Campi
 
                 ' Il Listbox rimane invisibile
                 moLstMenu(miIndiceCampo).Font = New Drawing.Font("Microsoft Sans Serif", SOLVILIN.TGDimensioneCaratteriOrdinari, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
-                If piDimensione <> 0 Then
-                End If
                 ' Only the silver box and the text box show. The ListBox is kept hidden.
                 moLstMenu(miIndiceCampo).Visible = False
                 mbNonLeggere = False
@@ -503,8 +486,7 @@ Partial Public Class Campi
             ' they have just been laid out again; after a date or menu field they keep the width
             ' narrowed before. Date and menu rows keep their width.
             For j = 0 To miIndiceCampo
-                If piTipo = Campi.Tipo.Data Or piTipo = Campi.Tipo.Menu Then
-                Else
+                If piTipo <> Campi.Tipo.Data And piTipo <> Campi.Tipo.Menu Then
                     If Not IsNothing(moTxtCampo(j)) Then
                         moTxtCampo(j).Width = moTxtCampo(j).Width - 16 ' tolgo 16 pixel per l'eventuale comparsa della barra di scorrimento verticale
                     End If

@@ -70,7 +70,7 @@ Partial Public Class Campi
             If moTxtCampo(Index).Text <> "" Then
 
                 'se il tipo valore di ritorno non è <password>, legge il testo del campo
-                If CDbl(msTipoValoriDiRitorno(Index)) <> 5 Then
+                If CDbl(msTipoValoriDiRitorno(Index)) <> Tipo.Password Then
 
                     Me.SOLVILIN.TGSintesiVocale.Scrivi(moTxtCampo(Index).Text, "", moTxtCampo(Index).Text & " ", moTxtCampo(Index).SelectionStart, 1, True)
 
@@ -85,9 +85,9 @@ Partial Public Class Campi
         End If
         ' While Ctrl is flagged, every key-up is ignored except the Ctrl release that clears the
         ' flag.
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             If (e.KeyCode = Keys.ControlKey) Then
-                mbCrtlPremuto = False
+                mbCtrlPremuto = False
             End If
         Else
 
@@ -127,7 +127,7 @@ Partial Public Class Campi
                         If Not mbNonLeggereCampo Then
                             If Trim(moTxtCampo(Index).Text) <> "" Then
                                 ' A password is read as asterisks, as above.
-                                If CDbl(msTipoValoriDiRitorno(Index)) <> 5 Then
+                                If CDbl(msTipoValoriDiRitorno(Index)) <> Tipo.Password Then
                                     Me.SOLVILIN.TGSintesiVocale.Leggi(moTxtCampo(Index).Text, "", "", 0, 0, True)
                                 Else
                                     Me.SOLVILIN.TGSintesiVocale.Leggi(StrDup(Len(moTxtCampo(Index).Text), "*"), "", "", 0, 0, True)
@@ -177,9 +177,9 @@ Partial Public Class Campi
                 Me.SOLVILIN.TGSintesiVocale.Scrivi(moTxtCampoGiorno(Index).Text, "", moTxtCampoGiorno(Index).Text & " ", moTxtCampoGiorno(Index).SelectionStart, 1, True)
             End If
         End If
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             If (e.KeyCode = Keys.ControlKey) Then
-                mbCrtlPremuto = False
+                mbCtrlPremuto = False
             End If
         Else
             Select Case e.KeyCode
@@ -248,9 +248,9 @@ Partial Public Class Campi
         If e.Shift AndAlso e.KeyCode = System.Windows.Forms.Keys.Tab Then
             mbSaltaCampoAnno = True
         End If
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             If (e.KeyCode = Keys.ControlKey) Then
-                mbCrtlPremuto = False
+                mbCtrlPremuto = False
             End If
         Else
             Select Case e.KeyCode
@@ -316,9 +316,9 @@ Partial Public Class Campi
         If e.Shift AndAlso e.KeyCode = System.Windows.Forms.Keys.Tab Then
             mbSaltaCampoGiorno = True
         End If
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             If (e.KeyCode = Keys.ControlKey) Then
-                mbCrtlPremuto = False
+                mbCtrlPremuto = False
             End If
         Else
             Select Case e.KeyCode
@@ -360,12 +360,12 @@ Partial Public Class Campi
 
     Private Sub TextBoxKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim Index As Integer = Array.IndexOf(moTxtCampo, sender)
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             Exit Sub
         End If
-        ' msTipoValoriDiRitorno must hold numeric text, since CDbl throws on anything else. Here 1
-        ' means decimal, 2 integer, 3 day part and 5 password.
-        If CDbl(msTipoValoriDiRitorno(Index)) = 1 Then
+        ' msTipoValoriDiRitorno must hold numeric text (a Tipo value), since CDbl throws on anything
+        ' else.
+        If CDbl(msTipoValoriDiRitorno(Index)) = Tipo.Numero Then
             ' Once a comma is present, another comma or point is refused with its own message
             ' before the general digit check.
             If InStr(moTxtCampo(Index).Text, ",") > 0 Then
@@ -397,7 +397,7 @@ Partial Public Class Campi
                 e.KeyChar = ","
             End If
         End If
-        If CDbl(msTipoValoriDiRitorno(Index)) = 2 Then
+        If CDbl(msTipoValoriDiRitorno(Index)) = Tipo.NumeroIntero Then
             If e.KeyChar >= "0" And e.KeyChar <= "9" Or e.KeyChar = Convert.ToChar(Keys.Back) Then
                 e.Handled = False
             Else
@@ -428,7 +428,7 @@ Partial Public Class Campi
         Next
         ' Decimal fields never read words, because "," and "." are separators and would read the
         ' number at every decimal mark. A password's words are never read either.
-        If CDbl(msTipoValoriDiRitorno(Index)) = 1 Or CDbl(msTipoValoriDiRitorno(Index)) = 5 Then bTrovato = False
+        If CDbl(msTipoValoriDiRitorno(Index)) = Tipo.Numero Or CDbl(msTipoValoriDiRitorno(Index)) = Tipo.Password Then bTrovato = False
         If Me.SOLVILIN.TGLeggiParole = True And bTrovato Then
             bTrovato = False
             NextPos = 0
@@ -463,11 +463,10 @@ Partial Public Class Campi
 
             Loop
         End If
-        ' Asc 8 is Backspace, which is never spoken as a character.
-        If Me.SOLVILIN.TGLeggiCaratteri And (Not Asc(e.KeyChar) = 8) Then
-            ' Type 5 is a password, so only the word for "character" is spoken, never the key
-            ' itself.
-            If CDbl(msTipoValoriDiRitorno(Index)) <> 5 Then
+        ' Backspace is never spoken as a character.
+        If Me.SOLVILIN.TGLeggiCaratteri And (Not Asc(e.KeyChar) = Keys.Back) Then
+            ' For a password only the word for "character" is spoken, never the key itself.
+            If CDbl(msTipoValoriDiRitorno(Index)) <> Tipo.Password Then
                 Me.SOLVILIN.TGSintesiVocale.LeggiCarattere(e.KeyChar, "", 0, 0, False)
             Else
                 Dim lsMessaggio As String
@@ -486,15 +485,15 @@ Partial Public Class Campi
 
     Private Sub TextBoxGiornoKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Dim Index As Integer = Array.IndexOf(moTxtCampoGiorno, sender)
-        If mbCrtlPremuto Then
+        If mbCtrlPremuto Then
             Exit Sub
         End If
         ' Day fields accept only digits and Backspace, and the digit is spoken here because this
         ' handler has no word reading.
-        If CDbl(msTipoValoriDiRitorno(Index)) = 3 Then
+        If CDbl(msTipoValoriDiRitorno(Index)) = Tipo.Data Then
             If e.KeyChar >= "0" And e.KeyChar <= "9" Or e.KeyChar = Convert.ToChar(Keys.Back) Then
                 e.Handled = False
-                If Me.SOLVILIN.TGLeggiCaratteri And (Not Asc(e.KeyChar) = 8) Then
+                If Me.SOLVILIN.TGLeggiCaratteri And (Not Asc(e.KeyChar) = Keys.Back) Then
                     Me.SOLVILIN.TGSintesiVocale.LeggiCarattere(e.KeyChar, "", 0, 0, False)
                 End If
             Else

@@ -4,7 +4,7 @@ Partial Public Class Campi
     ''' <summary>
     ''' True when the last separator found by Ctrl+Right was a space.
     ''' </summary>
-    Dim mbCrtlPremuto1 As Boolean
+    Dim mbSpazioTrovato As Boolean
     Dim mbFlagRiservato As Boolean
 
 
@@ -16,11 +16,11 @@ Partial Public Class Campi
 
         Dim liIndex As Integer
 
-        'Ricavo qual'è il campo da STATEMENTARE
+        'Ricavo qual'è il campo da GESTIRE
         liIndex = Array.IndexOf(moTxtCampoMese, sender)
 
         'Se premo il tasto CTRL non faccio nulla e non emetto alcun suono
-        If mbCrtlPremuto = True Then Exit Sub
+        If mbCtrlPremuto = True Then Exit Sub
 
         'Controllo il tipo di valori di ritorno del campo selezionato, se è NUMERICO posso immettere solo numeri
         If msTipoValoriDiRitorno(liIndex) = enumTipoValoriCampo.Numerico Then
@@ -59,11 +59,11 @@ Partial Public Class Campi
 
         Dim liIndex As Integer
 
-        'Ricavo qual'è il campo da STATEMENTARE
+        'Ricavo qual'è il campo da GESTIRE
         liIndex = Array.IndexOf(moTxtCampoAnno, sender)
 
         'Se premo il tasto CTRL non faccio nulla e non emetto alcun suono
-        If mbCrtlPremuto = True Then Exit Sub
+        If mbCtrlPremuto = True Then Exit Sub
 
         'Controllo il tipo di valori di ritorno del campo selezionato, se è NUMERICO posso immettere solo numeri
         If msTipoValoriDiRitorno(liIndex) = enumTipoValoriCampo.Numerico Then
@@ -105,7 +105,7 @@ Partial Public Class Campi
         End If
 
         'Imposto il flag su TRUE, in questo modo non emette suoni per i caratteri presenti nel campo
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
 
     End Sub
 
@@ -114,25 +114,23 @@ Partial Public Class Campi
     ''' Numerico and EtaCampi take integers only. Decimale takes one decimal separator, with dots
     ''' turned into commas. Returns False to cancel the paste.
     ''' </summary>
-    Private Function CampoIncollato(ByVal poTextBox As TextBox, ByVal piIndiceCampoCorente As Integer) As Boolean
+    Private Function CampoIncollato(ByVal poTextBox As TextBox, ByVal piIndiceCampoCorrente As Integer) As Boolean
 
         Dim lbTroncato As Boolean
         Dim lsMsg As String
         Dim liCarattere As Integer
         Dim lsCampo As String
-        Dim lsTipoCampo As String
 
         'Imposto il flag su TRUE, in questo modo non emette suoni per i caratteri presenti nel campo
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
 
         'Controllo se in memoria c'è qualcosa
         If Trim(Clipboard.GetText) <> "" Then
 
             'CConterllo il tipo  di campo su cui incollo il contenuto della memoria
-            lsTipoCampo = msTipoValoriDiRitorno(piIndiceCampoCorente)
 
             'Se i tipi campi sono NUMERICO e NUMERICO ETÀ
-            Select Case lsTipoCampo
+            Select Case msTipoValoriDiRitorno(piIndiceCampoCorrente)
                 Case enumTipoValoriCampo.Numerico, enumTipoValoriCampo.EtaCampi
 
                     'Se ho incollato un carattere che non è un numero, l'incollamento non legge nulla
@@ -237,7 +235,7 @@ Partial Public Class Campi
         mbAnnullato = True
 
         'Gestione di CTRL perchè, essendo l'ultima azione, deve essere gestita in modo diretto
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
 
         'Gestisco il flag per l'entrata del TEXTBOX campo in modo  che la procedura di GOTFOCUS possa gestire l'annullamento
         mbTextBoxGotFocus = True
@@ -262,7 +260,7 @@ Partial Public Class Campi
     ''' <summary>
     ''' Ctrl+Right reads the next word, where words end at any entry of msCaratteri. The first press
     ''' after entering (mbPrimoCarattere False) reads from the start without moving the caret. Later
-    ''' presses move the caret and read from there. mbCrtlPremuto1 records whether the nearest
+    ''' presses move the caret and read from there. mbSpazioTrovato records whether the nearest
     ''' separator found was a space, which sets the next start offset.
     ''' </summary>
     Private Sub CtrlRight(ByVal poTextBox As TextBox)
@@ -279,7 +277,7 @@ Partial Public Class Campi
         Dim liIndex As Integer
 
         'Imposto il flag su TRUE
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
         mbInizioCampo = False
 
         'Se il campo è vuoto
@@ -310,9 +308,9 @@ Partial Public Class Campi
                 If liPosizione > 0 Then
                     If liPosizione < liCarattereCorrente Then
                         If lsArrayCaratteri(liIndex) = " " Then
-                            mbCrtlPremuto1 = True
+                            mbSpazioTrovato = True
                         Else
-                            mbCrtlPremuto1 = False
+                            mbSpazioTrovato = False
                         End If
                         liCarattereCorrente = liPosizione
                         lbTrovato = True
@@ -342,7 +340,7 @@ Partial Public Class Campi
                 SOLVILIN.TGSintesiVocale.Leggi(lsBuffer, "", poTextBox.Text, liPosizioneIniziale, liNumCarattere, True)
             End If
 
-            mbCrtlPremuto = True
+            mbCtrlPremuto = True
         Else
             'Se sono già entrato nel campo
 
@@ -350,7 +348,7 @@ Partial Public Class Campi
             liPosizioneUltima = liCarattereCorrente
             For liIndex = 0 To UBound(lsArrayCaratteri)
                 'Se il carattere corrente è da saltare di default il sitema salete al carattere successivo altrimenti salta 2 caratteri
-                If mbCrtlPremuto1 = True Then
+                If mbSpazioTrovato = True Then
                     liPosizioneIniziale = poTextBox.SelectionStart + 1
                 Else
                     liPosizioneIniziale = poTextBox.SelectionStart + 2
@@ -360,9 +358,9 @@ Partial Public Class Campi
                 If liPosizioneUltima > 0 Then
                     If liPosizioneUltima < liCarattereCorrente Then
                         If lsArrayCaratteri(liIndex) = " " Then
-                            mbCrtlPremuto1 = True
+                            mbSpazioTrovato = True
                         Else
-                            mbCrtlPremuto1 = False
+                            mbSpazioTrovato = False
                         End If
                         liCarattereCorrente = liPosizioneUltima
                         lbTrovato = True
@@ -370,7 +368,7 @@ Partial Public Class Campi
                 End If
             Next
 
-            If mbCrtlPremuto1 = True Then
+            If mbSpazioTrovato = True Then
                 ' After a space the caret goes to its 1-based position, just past it. In "abc def"
                 ' the caret lands at 4, before "d".
                 liPosizioneIniziale = liCarattereCorrente
@@ -383,9 +381,8 @@ Partial Public Class Campi
                     ' mbFineCampo and moves the caret one step right. The next press puts the
                     ' caret at the end and says "finecampo".
                     If mbFineCampo = True Then
-                        mbFineCampo = True
 
-                        'Prima di emettere il messaggio di FINE calcolo e poi assegno la LUNGHEZZA del campo alla proprietà posizioneresto
+                        'Prima di emettere il messaggio di FINE calcolo e poi assegno la LUNGHEZZA del campo alla proprietà SelectionStart
                         poTextBox.SelectionStart = Len(poTextBox.Text)
 
                         SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni("finecampo"), "", "", 0, 0, True)
@@ -412,9 +409,9 @@ Partial Public Class Campi
                 If liPosizione > 0 Then
                     If liPosizione < liCarattereCorrente Then
                         If lsArrayCaratteri(liIndex) = " " Then
-                            mbCrtlPremuto1 = True
+                            mbSpazioTrovato = True
                         Else
-                            mbCrtlPremuto1 = False
+                            mbSpazioTrovato = False
                         End If
                         liCarattereCorrente = liPosizione
                         lbTrovato = True
@@ -435,8 +432,8 @@ Partial Public Class Campi
             'Se sono in CODA (cioè il carattere corrente è l'ultimo carattere del campo)
             ' A start of 1 is the end only after a step that was not past a space: after a space the
             ' start is the space itself, and 1 is the space before a last word at offset 2, as in "a bc".
-            If liPosizioneIniziale = 1 And Not mbCrtlPremuto1 Then
-                'Prima di emettere il messaggio di FINE calcolo e poi assegno la LUNGHEZZA del campo alla proprietà posizioneresto
+            If liPosizioneIniziale = 1 And Not mbSpazioTrovato Then
+                'Prima di emettere il messaggio di FINE calcolo e poi assegno la LUNGHEZZA del campo alla proprietà SelectionStart
                 liPosizioneIniziale = Len(poTextBox.Text)
                 poTextBox.SelectionStart = liPosizioneIniziale
 
@@ -453,7 +450,7 @@ Partial Public Class Campi
             End If
 
             'Girato il flag per la ricerca del primocarattere nel campo perchè sono entrato nel campo
-            mbCrtlPremuto = True
+            mbCtrlPremuto = True
 
         End If
 
@@ -477,7 +474,7 @@ Partial Public Class Campi
         Dim liNumCarattere As Integer
 
         'Imposto il flag su TRUE
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
         mbFineCampo = False
 
         'Se il campo è vuoto
@@ -519,7 +516,6 @@ Partial Public Class Campi
         If liNumSegniSpeciali = 0 Then
             If mbInizioCampo = True Then
                 mbPrimoCarattere = False
-                mbInizioCampo = True
                 SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni("iniziocampo"), "", "", 0, 0, True)
                 poTextBox.SelectionStart = 0
                 Exit Sub
@@ -568,7 +564,7 @@ Partial Public Class Campi
         End If
 
         'Girato il flag per la ricerca del primocarattere nel campo perchè sono entrato nel campo
-        mbCrtlPremuto = True
+        mbCtrlPremuto = True
 
     End Sub
 
@@ -593,7 +589,7 @@ Partial Public Class Campi
         'Abilito il flag per testare quando premo il tasto
         mbTastoPremuto = True
 
-        'Ricavo qual'è il campo da STATEMENTARE
+        'Ricavo qual'è il campo da GESTIRE
         liIndex = Array.IndexOf(moTxtCampo, sender)
 
         'Se premo CTRL + Z
@@ -810,7 +806,7 @@ Partial Public Class Campi
                         Exit Sub
 
                     'Se premo un tasto solo di testo azzero il campo e aggiorno il suo valore
-                    Case Keys.A To Keys.Z, Keys.NumPad0 To Keys.NumPad9, Keys.D0 To Keys.D9, 186 To 226, 106 To 111, Keys.Space
+                    Case Keys.A To Keys.Z, Keys.NumPad0 To Keys.NumPad9, Keys.D0 To Keys.D9, Keys.Oem1 To Keys.OemBackslash, Keys.Multiply To Keys.Divide, Keys.Space
                         'Gestisco la pulizia del campo solo se sono nel primo campo
                         If mbTextBoxGotFocus = True Then
                             ' Clearing in KeyDown happens before KeyPress inserts the character,

@@ -33,14 +33,14 @@ Partial Public Class Campi
     '
     sTipoValoriDiRitorno = msTipoValoriDiRitorno(iIndiceCampoSuccessivo)
     '
-    If sTipoValoriDiRitorno = CStr(3) Then
+    If sTipoValoriDiRitorno = CStr(Tipo.Data) Then
 
       moTxtCampoGiorno(iIndiceCampoSuccessivo).Focus()
       Exit Sub
     End If
     '
     Select Case sTipoValoriDiRitorno
-      Case CStr(0), CStr(1), CStr(2), CStr(5)
+      Case CStr(Tipo.Testo), CStr(Tipo.Numero), CStr(Tipo.NumeroIntero), CStr(Tipo.Password)
 
         moTxtCampo(iIndiceCampoSuccessivo).Focus()
 
@@ -72,14 +72,14 @@ Partial Public Class Campi
     '
     sTipoValoriDiRitorno = msTipoValoriDiRitorno(iIndiceCampoPrecedente)
     '
-    If sTipoValoriDiRitorno = CStr(3) Then
+    If sTipoValoriDiRitorno = CStr(Tipo.Data) Then
 
       moTxtCampoGiorno(iIndiceCampoPrecedente).Focus()
       Exit Sub
     End If
     '
     Select Case sTipoValoriDiRitorno
-      Case CStr(0), CStr(1), CStr(2), CStr(5)
+      Case CStr(Tipo.Testo), CStr(Tipo.Numero), CStr(Tipo.NumeroIntero), CStr(Tipo.Password)
 
         moTxtCampo(iIndiceCampoPrecedente).Focus()
 
@@ -348,7 +348,7 @@ Partial Public Class Campi
             ' CStr of an empty Tag gives "", and Trim makes blank help count as none.
             sDettaglioCampo = Trim(CStr(Me.moTxtCampoGiorno(iIndiceCampo).Tag))
 
-            If sDettaglioCampo <> ("") Then
+            If sDettaglioCampo <> "" Then
 
               Me.SOLVILIN.TGSintesiVocale.Leggi(sDettaglioCampo, "", "", 0, 0, True)
 

@@ -40,34 +40,34 @@ Partial Public Class Campi
                     ' and the second digit is replayed. For example, pasting "11" leaves "1" in
                     ' the box with code 49, and the D1 case then selects novembre.
                     Dim lText1 As String = Trim(Clipboard.GetText())
-                    Dim lCar As String
+                    Dim lNumeroMese As String
                     If lText1 = "1" Then
-                        lKeyCode = 49
+                        lKeyCode = Keys.D1
                     ElseIf lText1 = "2" Then
-                        lKeyCode = 50
+                        lKeyCode = Keys.D2
                     ElseIf lText1 = "3" Then
-                        lKeyCode = 51
+                        lKeyCode = Keys.D3
                     ElseIf lText1 = "4" Then
-                        lKeyCode = 52
+                        lKeyCode = Keys.D4
                     ElseIf lText1 = "5" Then
-                        lKeyCode = 53
+                        lKeyCode = Keys.D5
                     ElseIf lText1 = "6" Then
-                        lKeyCode = 54
+                        lKeyCode = Keys.D6
                     ElseIf lText1 = "7" Then
-                        lKeyCode = 55
+                        lKeyCode = Keys.D7
                     ElseIf lText1 = "8" Then
-                        lKeyCode = 56
+                        lKeyCode = Keys.D8
                     ElseIf lText1 = "9" Then
-                        lKeyCode = 57
+                        lKeyCode = Keys.D9
                     ElseIf lText1 = "10" Then
                         moTxtCampoMese(lTextBoxIndex).Text = "1"
-                        lKeyCode = 48
+                        lKeyCode = Keys.D0
                     ElseIf lText1 = "11" Then
                         moTxtCampoMese(lTextBoxIndex).Text = "1"
-                        lKeyCode = 49
+                        lKeyCode = Keys.D1
                     ElseIf lText1 = "12" Then
                         moTxtCampoMese(lTextBoxIndex).Text = "1"
-                        lKeyCode = 50
+                        lKeyCode = Keys.D2
                     ElseIf lText1 <> "" Then
                         Me.SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni("meseerrato"), "", "", 0, 0, True)
                         ' Any other number is no month. The old text goes back and the paste is
@@ -83,12 +83,12 @@ Partial Public Class Campi
                         ' Tag without "|" is taken whole as the month number here.
                         If InStr(moTxtCampoMese(lTextBoxIndex).Tag, "|") > 0 Then
                             Dim lTokenTag As String() = Split(moTxtCampoMese(lTextBoxIndex).Tag, "|")
-                            lCar = lTokenTag(1)
+                            lNumeroMese = lTokenTag(1)
                         Else
-                            lCar = Trim(moTxtCampoMese(lTextBoxIndex).Tag)
+                            lNumeroMese = Trim(moTxtCampoMese(lTextBoxIndex).Tag)
                         End If
                         Dim lSelectedMese As String
-                        Select Case lCar
+                        Select Case lNumeroMese
                             Case "1"
                                 lSelectedMese = "gennaio"
                                 ' Each month choice rebuilds the Tag as DettaglioMese of the old

@@ -66,7 +66,7 @@ Partial Public Class Campi
             Case Keys.Right, Keys.Delete
                 If e.KeyCode = Keys.Right Then mbNoCursore = True
 
-                If moTxtCampoAnno(lnIndexCampo).SelectionStart() = 0 Then
+                If moTxtCampoAnno(lnIndexCampo).SelectionStart = 0 Then
                     ' The first Right at the start is suppressed, so the caret stays and the first
                     ' character is spoken. For "2024" that speaks "2"; a second Right moves to 1
                     ' and speaks "0". Home and Backspace to the start reset this.
@@ -190,8 +190,8 @@ Partial Public Class Campi
     Private Sub BoxMenuTextBoxGotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
         If mbListBoxFocus = True Then Exit Sub
         Dim lnIndexCampo As Integer = Array.IndexOf(moTxtCampoBoxMenu, sender)
-        SOLVILIN.HeightAutofitListBox(CType(moLstMenu(lnIndexCampo), ListBox))
-        SOLVILIN.WidthAutofitListBox(CType(moLstMenu(lnIndexCampo), ListBox))
+        SOLVILIN.HeightAutofitListBox(moLstMenu(lnIndexCampo))
+        SOLVILIN.WidthAutofitListBox(moLstMenu(lnIndexCampo))
 
         ' The list opens 12 pixels right of the menu box and replaces the menu text box until
         ' ListBoxLostFocus shows it again.
@@ -231,8 +231,8 @@ Partial Public Class Campi
 
         Dim lnIndexCampo As Integer = Array.IndexOf(moTxtCampoMenu, sender)
         moTxtCampoMenu(lnIndexCampo).Visible = False
-        SOLVILIN.HeightAutofitListBox(CType(moLstMenu(lnIndexCampo), ListBox))
-        SOLVILIN.WidthAutofitListBox(CType(moLstMenu(lnIndexCampo), ListBox))
+        SOLVILIN.HeightAutofitListBox(moLstMenu(lnIndexCampo))
+        SOLVILIN.WidthAutofitListBox(moLstMenu(lnIndexCampo))
 
         moLstMenu(lnIndexCampo).Left = moTxtCampoBoxMenu(lnIndexCampo).Left + moTxtCampoBoxMenu(lnIndexCampo).Width + 12
         moLstMenu(lnIndexCampo).Top = moTxtCampoMenu(lnIndexCampo).Top
@@ -287,13 +287,13 @@ Partial Public Class Campi
                 End If
 
                 Select Case msTipoValoriDiRitorno(lnIndexCampo)
-                    Case 0, 1, 2, 5
+                    Case CInt(Tipo.Testo), CInt(Tipo.Numero), CInt(Tipo.NumeroIntero), CInt(Tipo.Password)
                         moTxtCampo(lnIndexCampo).Focus()
 
-                    Case 3
+                    Case CInt(Tipo.Data)
                         moTxtCampoGiorno(lnIndexCampo).Focus()
 
-                    Case 4
+                    Case CInt(Tipo.Menu)
                         moTxtCampoBoxMenu(lnIndexCampo).Focus()
                 End Select
 
@@ -471,13 +471,13 @@ Partial Public Class Campi
             ' The type is a string compared with numbers, so each value must convert to a number.
             ' 0, 1, 2 and 5 focus the plain box, 3 the day box of a date and 4 the menu box.
             Select Case msTipoValoriDiRitorno(lnIndexCampo)
-                Case 0, 1, 2, 5
+                Case CInt(Tipo.Testo), CInt(Tipo.Numero), CInt(Tipo.NumeroIntero), CInt(Tipo.Password)
                     moTxtCampo(lnIndexCampo).Focus()
 
-                Case 3
+                Case CInt(Tipo.Data)
                     moTxtCampoGiorno(lnIndexCampo).Focus()
 
-                Case 4
+                Case CInt(Tipo.Menu)
                     moTxtCampoBoxMenu(lnIndexCampo).Focus()
             End Select
         End If
@@ -586,10 +586,10 @@ Partial Public Class Campi
             Do
             Loop While Not SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
 
-            ' Type 5 never speaks its text; it speaks "caratterinascosti" even when empty. Other
+            ' A password field never speaks its text; it speaks "caratterinascosti" even when empty. Other
             ' types speak only non-blank text.
-            If Len(Trim(moTxtCampo(lnIndexCampo).Text)) > 0 Or msTipoValoriDiRitorno(lnIndexCampo) = 5 Then
-                If Not msTipoValoriDiRitorno(lnIndexCampo) = 5 Then
+            If Len(Trim(moTxtCampo(lnIndexCampo).Text)) > 0 Or msTipoValoriDiRitorno(lnIndexCampo) = CInt(Tipo.Password) Then
+                If Not msTipoValoriDiRitorno(lnIndexCampo) = CInt(Tipo.Password) Then
                     SOLVILIN.TGSintesiVocale.Leggi(moTxtCampo(lnIndexCampo).Text, "", "", 0, 0, True)
                 Else
                     lsVoce = TGStringhe.Traduzioni("caratterinascosti")

@@ -381,19 +381,17 @@ Partial Public Class Campi
 
     End Sub
     ''' <summary>
-    ''' Activated fires each time the window regains focus. dVisualizzato keeps the title from being
+    ''' Activated fires each time the window regains focus. mbTitoloLetto keeps the title from being
     ''' read more than once.
     ''' </summary>
     Private Sub Campi_Activated(sender As Object, e As EventArgs) Handles Me.Activated
-        If Trim(msTitolo) = "" Then
-            'continua
-        Else
+        If Trim(msTitolo) <> "" Then
             Dim lsParoleSpeciali As String
             If SOLVILIN.TGLingua = "IT" Then lsParoleSpeciali = TGStringhe.ParoleSpeciali(msTitolo)
 
-            If Not dVisualizzato Then SOLVILIN.TGSintesiVocale.Leggi(msTitolo, lsParoleSpeciali, "",,, True)
+            If Not mbTitoloLetto Then SOLVILIN.TGSintesiVocale.Leggi(msTitolo, lsParoleSpeciali, "",,, True)
 
-            dVisualizzato = True
+            mbTitoloLetto = True
         End If
 
 
@@ -454,7 +452,7 @@ Partial Public Class Campi
         ' focus back to it.
         For liI = 0 To UBound(mbObbligatorio)
             If mbObbligatorio(liI) And Trim(msValoriDiRitorno(liI)) = "" Then
-                Dim mgMessBox As New MessageBox
+                Dim loMessageBox As New MessageBox
 
                 If miIndiceCampo > 0 Then
                     mbNoFocusPrimoCampo = True
@@ -463,7 +461,7 @@ Partial Public Class Campi
                 msMemVoce = ""
                 lsTitolo = TGStringhe.Traduzioni("ilcampo") & " " & Replace(msVoceCampo(liI), ":", "") & ". " & TGStringhe.Traduzioni("obbligatorio")
                 SOLVILIN.TGSintesiVocale.Scrivi(lsTitolo,, "", 0, 0, True)
-                mgMessBox.Chiama(lsTitolo, MessageBox.Bottoni.Ok, True, "")
+                loMessageBox.Chiama(lsTitolo, MessageBox.Bottoni.Ok, True, "")
                 e.Cancel = True
                 Select Case msTipoValoriDiRitorno(liI)
                     Case CInt(Tipo.Testo), CInt(Tipo.Numero), CInt(Tipo.NumeroIntero), CInt(Tipo.Password)
@@ -500,15 +498,15 @@ Partial Public Class Campi
     ''' Returns the Tag text before the first "|", or the whole Tag when there is none. Example:
     ''' "abc|3" gives "abc".
     ''' </summary>
-    Public Function DettaglioMese(poTagTextMese As String) As String
+    Public Function DettaglioMese(psTagMese As String) As String
         Dim liPosizione As Integer
 
-        liPosizione = InStr(poTagTextMese, "|")
+        liPosizione = InStr(psTagMese, "|")
 
         If (liPosizione > 0) Then
-            DettaglioMese = Mid(poTagTextMese, 1, liPosizione - 1)
+            DettaglioMese = Mid(psTagMese, 1, liPosizione - 1)
         Else
-            DettaglioMese = poTagTextMese
+            DettaglioMese = psTagMese
         End If
 
     End Function
@@ -516,6 +514,6 @@ Partial Public Class Campi
     ''' <summary>
     ''' Set after the title is first read, for this instance's lifetime.
     ''' </summary>
-    Dim dVisualizzato As Boolean
+    Dim mbTitoloLetto As Boolean
 
 End Class

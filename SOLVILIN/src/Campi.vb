@@ -102,7 +102,7 @@ Partial Public Class Campi
     Private mbTabShiftPremuto As Boolean
     Private mbTabPremuto As Boolean
     Private mbTextBoxGotFocus As Boolean
-    Private mbCrtlPremuto As Boolean
+    Private mbCtrlPremuto As Boolean
 
     '302
     Private msMemCampo As String
