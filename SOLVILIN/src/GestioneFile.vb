@@ -130,7 +130,7 @@ Public Class GestioneFile
                     TGNomeMenu.Text = psNomeMenu
                 End If
                 DataBase.ApriConnessione(SOLVILIN.PathPrincipale + "\DataBase\Impostazioni.mdb")
-                Dim msPathFile As String
+                Dim msCartellaRecente As String
                 Dim msQuery As String = "Select PATH From CARTELLERECENTI Order By DATA Desc"
                 DataSet = DataBase.Query(msQuery, "CartelleRecenti")
                 ' Four slots are enough because the conferma branch prunes CARTELLERECENTI to at
@@ -140,19 +140,19 @@ Public Class GestioneFile
                 ' Recent folders have no F1 details.
                 ReDim TGDettagliMenu(3)
                 For i = 0 To DataSet.Tables("CartelleRecenti").Rows.Count - 1
-                    msPathFile = DataSet.Tables("CartelleRecenti").Rows(i)(0).ToString
+                    msCartellaRecente = DataSet.Tables("CartelleRecenti").Rows(i)(0).ToString
                     ' A two-character path is a drive root, so C: is shown as C followed by the
                     ' translated root word. Special folder prefixes are then replaced with
                     ' translated names for display only; TGVociMenu keeps the stored path.
-                    If Len(msPathFile) = 2 Then
-                        msPathFile = Mid(msPathFile, 1, 1) + ", " + TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("radice"))
+                    If Len(msCartellaRecente) = 2 Then
+                        msCartellaRecente = Mid(msCartellaRecente, 1, 1) + ", " + TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("radice"))
                     End If
-                    msPathFile = Replace(msPathFile, Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("documenti"))))
-                    msPathFile = Replace(msPathFile, Environment.GetFolderPath(Environment.SpecialFolder.Desktop), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("desktop"))))
-                    msPathFile = Replace(msPathFile, Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("masterizzatore"))))
-                    TGMenu.Items.Add(msPathFile)
+                    msCartellaRecente = Replace(msCartellaRecente, Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("documenti"))))
+                    msCartellaRecente = Replace(msCartellaRecente, Environment.GetFolderPath(Environment.SpecialFolder.Desktop), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("desktop"))))
+                    msCartellaRecente = Replace(msCartellaRecente, Environment.GetFolderPath(Environment.SpecialFolder.CDBurning), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("masterizzatore"))))
+                    TGMenu.Items.Add(msCartellaRecente)
                     TGVociMenu(i) = "confermacartellarecente|" + DataSet.Tables("CartelleRecenti").Rows(i)(0).ToString
-                    TGVociMenuLettura(i) = msPathFile
+                    TGVociMenuLettura(i) = msCartellaRecente
                 Next
                 DataBase.ChiudiConnessione()
             Case Else
@@ -598,11 +598,11 @@ Public Class GestioneFile
                                 moPictureBoxIngranditore.Controls.Add(TGMessageBox.SOLVILIN.TGSintesiVocale.ing)
                                 tmrMenuActivated.Enabled = False
                                 Dim msMessaggio As String = Replace(TGStringhe.Traduzioni("ilfileegiaesistentesovrascriverlo"), "###NOMEFILE###", msPathFile)
-                                Dim msRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
+                                Dim loRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
                                 ' Yes closes the dialog with msPathFile holding the existing file.
                                 ' No keeps the dialog open and re-enables the timer so the menu is
                                 ' announced again.
-                                If msRisposta = MessageBox.Valori.Yes Then
+                                If loRisposta = MessageBox.Valori.Yes Then
                                     mbExitLeggiSi = True
                                     ' Dispose ends ShowDialog, and Chiama returns msPathFile.
                                     Me.Dispose()
@@ -634,8 +634,7 @@ Public Class GestioneFile
                             LeggiVoceMenu()
                         End If
                     Case "documenti", "desktop", "masterizzatore"
-                        Dim msIdMenuSelezionato As String = TGVociMenu(TGMenu.SelectedIndex)
-                        Select Case msIdMenuSelezionato
+                        Select Case msIdMenu
                             Case "documenti"
                                 msCartelleSpeciali = "documenti"
                                 ' msDisco becomes the real folder path while msCartelleSpeciali
@@ -710,8 +709,8 @@ Public Class GestioneFile
                             moPictureBoxIngranditore.Controls.Add(TGMessageBox.SOLVILIN.TGSintesiVocale.ing)
                             tmrMenuActivated.Enabled = False
                             Dim msMessaggio As String = Replace(TGStringhe.Traduzioni("ilfileegiaesistentesovrascriverlo"), "###NOMEFILE###", msPathFile)
-                            Dim msRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
-                            If msRisposta = MessageBox.Valori.Yes Then
+                            Dim loRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
+                            If loRisposta = MessageBox.Valori.Yes Then
                                 mbExitLeggiSi = True
                                 Me.Dispose()
                             Else
@@ -760,8 +759,8 @@ Public Class GestioneFile
                                 moPictureBoxIngranditore.Controls.Add(TGMessageBox.SOLVILIN.TGSintesiVocale.ing)
                                 tmrMenuActivated.Enabled = False
                                 Dim msMessaggio As String = Replace(TGStringhe.Traduzioni("ilfileegiaesistentesovrascriverlo"), "###NOMEFILE###", msPathFile)
-                                Dim msRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
-                                If msRisposta = MessageBox.Valori.Yes Then
+                                Dim loRisposta As MessageBox.Valori = TGMessageBox.Chiama(msMessaggio, MessageBox.Bottoni.YesNo, False, "")
+                                If loRisposta = MessageBox.Valori.Yes Then
                                     mbExitLeggiSi = True
                                     Me.Dispose()
                                 Else
@@ -1010,11 +1009,8 @@ Public Class GestioneFile
                                     If Len(msDisco) <= 2 Then
                                         CreaMenu("cartelle|" + msDisco, Replace(msDisco, ":", "") + ", " + TGStringhe.Traduzioni("radice") + ", " + TGStringhe.Traduzioni("cartelle"))
                                     Else
-                                        ' This local shadows the field msCartelleSpeciali and only
-                                        ' feeds the title. The field set just above is left
-                                        ' unchanged.
-                                        Dim msCartelleSpeciali As String = Replace(msDisco, Mid(msDisco, 1, 1) + ":\", "")
-                                        CreaMenu("cartelle|" + msDisco, TGStringhe.Traduzioni("disco") + ": " + Mid(msDisco, 1, 1) + ", " + TGStringhe.Traduzioni("cartella") + ": " + msCartelleSpeciali + ", " + TGStringhe.Traduzioni("cartelle"))
+                                        Dim msCartella As String = Replace(msDisco, Mid(msDisco, 1, 1) + ":\", "")
+                                        CreaMenu("cartelle|" + msDisco, TGStringhe.Traduzioni("disco") + ": " + Mid(msDisco, 1, 1) + ", " + TGStringhe.Traduzioni("cartella") + ": " + msCartella + ", " + TGStringhe.Traduzioni("cartelle"))
                                     End If
                                     mbNonLeggere = False
                                     LeggiMenu()
@@ -1050,13 +1046,11 @@ Public Class GestioneFile
                 If mbSelezionaUltimoMenu Then
                     mbSelezionaUltimoMenu = False
                     TGMenu.SetSelected(TGMenu.Items.Count - 1, True)
-                Else
                 End If
             Case Keys.Down
                 If mbSelezionaPrimoMenu Then
                     mbSelezionaPrimoMenu = False
                     TGMenu.SetSelected(0, True)
-                Else
                 End If
             Case Keys.Right
                 mbNonLeggere = False
@@ -1117,7 +1111,7 @@ Public Class GestioneFile
     End Sub
     Private mbAttivazioneHandles As Boolean
     Private mbAttivazioneFormActivated As Boolean
-    Private Sub Menu_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub GestioneFile_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         If mbAttivazioneFormActivated Then Exit Sub
         ' Activated only starts the 1 ms timer, so the menu is announced after activation has
         ' completed.
@@ -1127,7 +1121,7 @@ Public Class GestioneFile
         Me.BackColor = SOLVILIN.ConvertiColore("bluchiaro")
         BloccaPuntatore(Me)
     End Sub
-    Private Sub Menu_BindingContextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.BindingContextChanged
+    Private Sub GestioneFile_BindingContextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.BindingContextChanged
     End Sub
     Private Sub tmrMenuActivated_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrMenuActivated.Tick
         mbNonLeggere = False

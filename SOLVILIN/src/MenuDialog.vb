@@ -196,13 +196,11 @@ Public Class MenuDialog
 		TGNomeMenu.Left = 0
 
 		'VERIFICO PRIMA SE SUPERA IL LIMITE E NEL QUAL CASO LO FORZO
-		Dim lbMoreForm As Boolean
+		Dim lbScroll As Boolean
 
 		If TGMenu.Height > 300 Then
-			lbMoreForm = True
+			lbScroll = True
 			TGMenu.Height = 300
-		Else
-
 		End If
 
 		'ADATTO LARGHEZZA PER IL LISTO
@@ -210,7 +208,7 @@ Public Class MenuDialog
 
 		If TGMenu.Width >= SOLVILIN.WidthAutofitForm(Me) Then
 
-			If lbMoreForm Then
+			If lbScroll Then
 				' When the height was capped at 300, the form is made wider than the list.
 				Me.Width = TGMenu.Width + (SystemInformation.Border3DSize.Width * 8)
 			Else
@@ -299,7 +297,7 @@ Public Class MenuDialog
 
 		Dim lsMenu As String
 
-		Dim lsVoci As String
+		Dim lsTesto As String
 
 		Dim lsLettura As String
 
@@ -329,9 +327,9 @@ Public Class MenuDialog
 		End If
 
 		' The displayed text keeps the full stop, and only the spoken text swaps it for a comma.
-		lsVoci = lsMenu & Me.TGNomeMenu.Text & ". " & lsNumeroVoci
+		lsTesto = lsMenu & Me.TGNomeMenu.Text & ". " & lsNumeroVoci
 
-		SOLVILIN.TGSintesiVocale.Leggi(lsVoci, lsLettura, "", 0, 0, True)
+		SOLVILIN.TGSintesiVocale.Leggi(lsTesto, lsLettura, "", 0, 0, True)
 	End Sub
 
 	Private Sub LeggiVoceMenu()
@@ -574,7 +572,7 @@ Public Class MenuDialog
 
 	End Sub
 
-	Private Sub FormDialog_Activated(sender As Object, e As EventArgs) Handles _
+	Private Sub MenuDialog_Activated(sender As Object, e As EventArgs) Handles _
 	Me.Activated
 
 		Static sbGiaAttivato As Boolean
@@ -598,7 +596,7 @@ Public Class MenuDialog
 
 	End Sub
 
-	Private Sub FormDialog_BindingContextChanged(sender As Object, e As EventArgs) Handles _
+	Private Sub MenuDialog_BindingContextChanged(sender As Object, e As EventArgs) Handles _
 	Me.BindingContextChanged
 
 	End Sub
@@ -620,17 +618,13 @@ Public Class MenuDialog
 
 		If Not Trim(msDescrizione) = "" Then
 
-			If Not Trim(msDescrizione) = "" Then
+			If SOLVILIN.TGLingua = "IT" Then
 
-				If SOLVILIN.TGLingua = "IT" Then
-
-					lsLettura = TGStringhe.ParoleSpeciali(TGStringhe.Traduzioni(msDescrizione))
-
-				End If
-
-				SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni(msDescrizione), lsLettura, "", 0, 0, True)
+				lsLettura = TGStringhe.ParoleSpeciali(TGStringhe.Traduzioni(msDescrizione))
 
 			End If
+
+			SOLVILIN.TGSintesiVocale.Leggi(TGStringhe.Traduzioni(msDescrizione), lsLettura, "", 0, 0, True)
 
 			' This waits, processing messages, until the engine reports it is done, so the menu
 			' title is read only after the description has finished.
