@@ -1,5 +1,5 @@
 Imports OleDb
-Module Module1
+Module Puntatore
 
     Public Sub BloccaPuntatore(poForm As System.Windows.Forms.Form)
         Dim lResult As Long
@@ -14,10 +14,8 @@ Module Module1
     Public Sub SbloccaPuntatore(poForm As System.Windows.Forms.Form)
         Dim lResult As Long
         Dim lwRect As Rectangle
-        Dim hWnd As Long
 
-        hWnd = GetDesktopWindow()
-        lResult = GetWindowRect(CInt(hWnd), lwRect)
+        lResult = GetWindowRect(GetDesktopWindow(), lwRect)
         lResult = ClipCursor(lwRect)
     End Sub
 End Module

@@ -34,7 +34,7 @@ Public Class Internet
         moTimer.Enabled = False
     End Sub
 
-    Sub DownloadFile(ByVal psLinkFile As String, ByVal psPathFile As String, ByRef poIngranditore As PictureBox, Optional ByVal pbNoMessaggeBox As Boolean = False, Optional ByVal pbNoSuono As Boolean = False)
+    Sub DownloadFile(ByVal psLinkFile As String, ByVal psPathFile As String, ByRef poIngranditore As PictureBox, Optional ByVal pbNoMessageBox As Boolean = False, Optional ByVal pbNoSuono As Boolean = False)
         moPictureBoxIngranditore = poIngranditore
         msPathFile = psPathFile
         msPathFile = Replace(msPathFile, Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), Trim(TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("documenti"))))
@@ -46,7 +46,7 @@ Public Class Internet
         End If
 
         Dim loWebClient As New WebClient
-        If pbNoMessaggeBox = False Then
+        If pbNoMessageBox = False Then
             AddHandler loWebClient.DownloadFileCompleted, AddressOf DownloadCompletatoMessage
         Else
             AddHandler loWebClient.DownloadFileCompleted, AddressOf DownloadCompletato
@@ -147,12 +147,12 @@ Public Class Internet
 
         On Error Resume Next
         Dim loResponse As WebResponse = loRequest.GetResponse()
-        Dim ldLastModCamera As DateTime = Nothing
+        Dim ldLastModServer As DateTime = Nothing
         Dim liContaHeaders As Integer
 
         For liContaHeaders = 0 To loResponse.Headers.Count - 1
             If loResponse.Headers.Keys(liContaHeaders) = "Last-Modified" Then
-                ldLastModCamera = loResponse.Headers.Item(liContaHeaders)
+                ldLastModServer = loResponse.Headers.Item(liContaHeaders)
                 Exit For
             End If
         Next
@@ -160,7 +160,7 @@ Public Class Internet
 
         Dim ldLastModificata As DateTime
         ldLastModificata = File.GetLastWriteTime(SOLVILIN.PathPrincipale() & "\" & psNomePlugin & ".exe")
-        If DateTime.Compare(ldLastModificata, ldLastModCamera) < 0 Then
+        If DateTime.Compare(ldLastModificata, ldLastModServer) < 0 Then
             lbAggiorna = True
         End If
 

@@ -42,7 +42,7 @@ Public Class Menu
     Public mbMostraCursore As Boolean
     Public mbNoSelectedIndexChanged As Boolean
 
-    Private mbNoSoud As Boolean
+    Private mbNoSuono As Boolean
     Private msExtraDettaglio As String
 
     Private Const MBT_MARGINE_SUPERIORE_LISTBOX As Byte = 0
@@ -60,7 +60,7 @@ Public Class Menu
         Dim miLeft As Integer
         If piWidthForm > 0 Then
             Dim miWidthLabelMenu As Integer
-            For i = 0 To miIndiceListBox - 0
+            For i = 0 To miIndiceListBox
 
                 If i = 0 Then
 
@@ -216,8 +216,7 @@ Public Class Menu
         Dim msSelect As String
         Dim moDataBase As New DataBase
         Dim msInsert As String
-        Dim miVelocita As Integer
-        Dim msActionQuery As String
+        Dim msNumeroVoci As String
 
         If pbLeggiSolo = False Then
 
@@ -265,8 +264,7 @@ Public Class Menu
                     Case "velocita"
 
                         ' Rate maps as rate + 10, so -10 selects item 0 and 10 selects item 20.
-                        miVelocita = SOLVILIN.TGSintesiVocale.TGVelocitaSintesi + 10
-                        TGMenu(miIndiceListBox).SetSelected(miVelocita, True)
+                        TGMenu(miIndiceListBox).SetSelected(SOLVILIN.TGSintesiVocale.TGVelocitaSintesi + 10, True)
 
                     Case Else
                         TGMenu(miIndiceListBox).SetSelected(0, True)
@@ -284,22 +282,20 @@ Public Class Menu
             msLeggiMenu = TGStringhe.Traduzioni("menu") & ": "
         End If
 
-        msActionQuery = " " & TGStringhe.Traduzioni("voci") & "."
-
         If TGMenu(miIndiceListBox).Items.Count = 1 Then
-            msActionQuery = TGStringhe.Traduzioni("unavoce") & "."
+            msNumeroVoci = TGStringhe.Traduzioni("unavoce") & "."
         Else
-            msActionQuery = TGMenu(miIndiceListBox).Items.Count & " " & TGStringhe.Traduzioni("voci") & "."
+            msNumeroVoci = TGMenu(miIndiceListBox).Items.Count & " " & TGStringhe.Traduzioni("voci") & "."
         End If
 
         If SOLVILIN.TGLingua = "IT" Then
-            msTestoALettura = TGStringhe.ParoleSpeciali(Replace(msLeggiMenu, ".", ",") & TGNomeMenu(miIndiceListBox).Tag & ", " & msActionQuery)
+            msTestoALettura = TGStringhe.ParoleSpeciali(Replace(msLeggiMenu, ".", ",") & TGNomeMenu(miIndiceListBox).Tag & ", " & msNumeroVoci)
         Else
-            msTestoALettura = Replace(msLeggiMenu, ".", ",") & TGNomeMenu(miIndiceListBox).Text & ", " & msActionQuery
+            msTestoALettura = Replace(msLeggiMenu, ".", ",") & TGNomeMenu(miIndiceListBox).Text & ", " & msNumeroVoci
         End If
 
 
-        msLeggi = msLeggiMenu & TGNomeMenu(miIndiceListBox).Text & ". " & msActionQuery
+        msLeggi = msLeggiMenu & TGNomeMenu(miIndiceListBox).Text & ". " & msNumeroVoci
 
         ' The shown text and the spoken text are passed separately.
         SOLVILIN.TGSintesiVocale.Leggi(msLeggi, msTestoALettura, "", 0, 0, True)
@@ -434,7 +430,7 @@ Public Class Menu
             ' Adding a pre-checked item can raise ItemCheck. This flag keeps MenuItemCheck from
             ' playing its sound for it.
             If pbChecked Then
-                mbNoSoud = True
+                mbNoSuono = True
             End If
 
             If SOLVILIN.TGLingua = "IT" Then
@@ -444,7 +440,7 @@ Public Class Menu
             End If
 
             If pbChecked Then
-                mbNoSoud = False
+                mbNoSuono = False
             End If
 
         Else
@@ -488,7 +484,7 @@ Public Class Menu
     Private Sub MenuItemCheck(sender As Object, e As ItemCheckEventArgs)
         On Error Resume Next
 
-        If Not mbNoSoud Then
+        If Not mbNoSuono Then
             My.Computer.Audio.Play(SOLVILIN.PathPrincipale() & "\Suoni\SelezionaVoce.wav", Microsoft.VisualBasic.AudioPlayMode.WaitToComplete)
         End If
 
@@ -563,8 +559,6 @@ Public Class Menu
                     mbSelezionaUltimoMenu = False
                     TGMenu(miIndiceListBox).SetSelected(TGMenu(miIndiceListBox).Items.Count - 1, True)
 
-                Else
-
                 End If
 
             Case Keys.Down
@@ -576,8 +570,6 @@ Public Class Menu
 
                     mbSelezionaPrimoMenu = False
                     TGMenu(miIndiceListBox).SetSelected(0, True)
-
-                Else
 
                 End If
 
@@ -852,7 +844,7 @@ Public Class Menu
         On Error Resume Next
         Dim msLeggiMenu As String
         Dim msLeggi As String
-        Dim msActionQuery As String
+        Dim msNumeroVoci As String
         Dim msTestoALettura As String
 
         If TGMenu(miIndiceListBox).Tag <> "principale" Then
@@ -860,19 +852,19 @@ Public Class Menu
         End If
 
         If TGMenu(UBound(TGMenu)).Items.Count = 1 Then
-            msActionQuery = TGStringhe.Traduzioni("unavoce") & "."
+            msNumeroVoci = TGStringhe.Traduzioni("unavoce") & "."
         Else
-            msActionQuery = TGMenu(UBound(TGMenu)).Items.Count & " " & TGStringhe.Traduzioni("voci") & "."
+            msNumeroVoci = TGMenu(UBound(TGMenu)).Items.Count & " " & TGStringhe.Traduzioni("voci") & "."
         End If
 
 
         If SOLVILIN.TGLingua = "IT" Then
-            msTestoALettura = TGStringhe.ParoleSpeciali(Replace(msLeggiMenu, ".", ",") & TGNomeMenu(UBound(TGMenu)).Tag & ", " & msActionQuery)
+            msTestoALettura = TGStringhe.ParoleSpeciali(Replace(msLeggiMenu, ".", ",") & TGNomeMenu(UBound(TGMenu)).Tag & ", " & msNumeroVoci)
         Else
-            msTestoALettura = Replace(msLeggiMenu, ".", ",") & TGNomeMenu(UBound(TGMenu)).Text & ", " & msActionQuery
+            msTestoALettura = Replace(msLeggiMenu, ".", ",") & TGNomeMenu(UBound(TGMenu)).Text & ", " & msNumeroVoci
         End If
 
-        msLeggi = msLeggiMenu & TGNomeMenu(UBound(TGMenu)).Text & ". " & msActionQuery
+        msLeggi = msLeggiMenu & TGNomeMenu(UBound(TGMenu)).Text & ". " & msNumeroVoci
 
         SOLVILIN.TGSintesiVocale.Leggi(msLeggi, msTestoALettura, "", 0, 0, True)
 

@@ -186,8 +186,7 @@ Public Class MessageBox
     End Function
 
     Sub ButtonClick(sender As Object, e As EventArgs)
-        ' 0 is Valori.Ok.
-        miValore = 0
+        miValore = Valori.Ok
         Me.Close()
     End Sub
 
@@ -241,25 +240,23 @@ Public Class MessageBox
             Case Keys.Enter, Keys.Right
                 mbMenuTornaIndietro = True
                 mbNonLeggere = True
-                ' Results are stored as Bottoni constants whose numbers equal Valori. For example,
-                ' "no" stores YesNoCancel (3), which equals Valori.No, and Cancel stores OkCancel
-                ' (1), which equals Valori.Cancel.
+                ' miValore still holds the layout here; the chosen item replaces it with the result.
                 Select Case miValore
                     Case Bottoni.OkCancel
                         Select Case moLstButton.SelectedIndex
                             Case 0
-                                miValore = Bottoni.Ok
+                                miValore = Valori.Ok
                             Case 1
-                                miValore = Bottoni.OkCancel
+                                miValore = Valori.Cancel
                         End Select
                     Case Bottoni.YesNo, Bottoni.YesNoCancel
                         Select Case moLstButton.SelectedIndex
                             Case 0
-                                miValore = Bottoni.YesNo
+                                miValore = Valori.Yes
                             Case 1
-                                miValore = Bottoni.YesNoCancel
+                                miValore = Valori.No
                             Case 2
-                                miValore = Bottoni.OkCancel
+                                miValore = Valori.Cancel
                         End Select
                 End Select
                 mbScelto = True
@@ -269,7 +266,7 @@ Public Class MessageBox
             Case Keys.Escape, Keys.Left
                 mbMenuVaiAvanti = True
                 mbNonLeggere = True
-                miValore = Bottoni.OkCancel
+                miValore = Valori.Cancel
                 mbScelto = True
                 Me.Close()
         End Select
@@ -285,15 +282,11 @@ Public Class MessageBox
                 If mbSelezionaUltimoMenu = True Then
                     mbSelezionaUltimoMenu = False
                     moLstButton.SetSelected(moLstButton.Items.Count - 1, True)
-                Else
-
                 End If
             Case Keys.Down
                 If mbSelezionaPrimoMenu = True Then
                     mbSelezionaPrimoMenu = False
                     moLstButton.SetSelected(0, True)
-                Else
-
                 End If
             Case Keys.Right
                 mbNonLeggere = False

@@ -52,12 +52,12 @@ Public Class SOLVILIN
             Me.TGVelocitaSintesi = loDS.Tables("SintetizzatoreDiVoce").Rows(0).Item(2).ToString
 
         Else
-            Dim lsVoci = Split(Me.TGSintesiVocale.getVoci, "|")
+            Dim lasVoci = Split(Me.TGSintesiVocale.getVoci, "|")
             ' Voice entries are separated by "|" and their fields by "§". The second entry (index
             ' 1) is taken, and its first field is used as the voice name. The list must hold at
             ' least two entries, or this line throws IndexOutOfRangeException.
-            Dim lsVoceTemp = Split(lsVoci(1), "§")
-            lsSintesi = lsVoceTemp(0)
+            Dim lasVoce = Split(lasVoci(1), "§")
+            lsSintesi = lasVoce(0)
             ' Setto le impostazioni iniziali come di default della sintesi vocale
             Me.TGVolumeSintesi = 70
             Me.TGVelocitaSintesi = -1
@@ -232,7 +232,7 @@ Public Class SOLVILIN
 
         loGraphics = poForm.CreateGraphics
 
-        Dim w As Integer = Convert.ToInt32(loGraphics.MeasureString(Convert.ToString(poForm.Text), Windows.Forms.SystemInformation.MenuFont).Width)
+        Dim w As Integer = Convert.ToInt32(loGraphics.MeasureString(poForm.Text, Windows.Forms.SystemInformation.MenuFont).Width)
         loGraphics.Dispose()
         Return w + (Windows.Forms.SystemInformation.FixedFrameBorderSize.Width * 10)
 
@@ -346,8 +346,7 @@ Public Class SOLVILIN
             Else
                 ' For "C:\Src\Plugins\Foo", "Plugins" is found at position 8, so the result is
                 ' "C:\Src\MivaTro\bin\Debug".
-                Dim lsTemp1 = Mid(Application.StartupPath, 1, liIdx - 1)
-                lsPath = lsTemp1 & "MivaTro\bin\Debug"
+                lsPath = Mid(Application.StartupPath, 1, liIdx - 1) & "MivaTro\bin\Debug"
             End If
         Else
             lsPath = Application.StartupPath

@@ -123,7 +123,7 @@ Public Class Stringhe
             ' each such word.
             For i = 0 To UBound(lasParole)
                 If InStr(lasParole(i), "¶") > 0 Then
-                    loDataBase.ApriConnessione((Me.SOLVILIN.PathPrincipale & "\DataBase\ParoleSpeciali.mdb"))
+                    loDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\ParoleSpeciali.mdb")
 
                     ' When the second character is a period, the periods are kept so that dotted
                     ' abbreviations match their ID as written.
@@ -151,8 +151,6 @@ Public Class Stringhe
                     End If
 
                     loDataBase.ChiudiConnessione()
-                Else
-                    lasParole(i) = lasParole(i)
                 End If
             Next
 
@@ -234,7 +232,7 @@ Public Class Stringhe
         loDataSet = New DataSet
         loDataBase = New DataBase
 
-        loDataBase.ApriConnessione((Me.SOLVILIN.PathPrincipale & "\DataBase\Traduzioni.mdb"))
+        loDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Traduzioni.mdb")
 
         ' The column name comes from the language code, for example DESCRIZIONEIT for "IT". If no
         ' row is found, the function returns Nothing.

@@ -6,7 +6,7 @@ Public Class Form
         Top = 0
         Left = 0
         ' Must equal the whole argument string.
-        If Command.ToString = "debug" Then
+        If Command() = "debug" Then
             TopMost = False
         Else
             TopMost = True
