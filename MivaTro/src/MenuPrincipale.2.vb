@@ -90,9 +90,9 @@ Partial Public Class MenuPrincipale
         Dim loMessaggio As MessageBox
         Dim loValoriMessaggio As MessageBox.Valori
         Dim loMessaggio9 As MessageBox
-        Dim loValoriMessaggio3 As MessageBox.Valori
+        Dim loValoriMessaggioVelocita As MessageBox.Valori
         Dim loMessaggio13 As MessageBox
-        Dim loMessaggio16 As MessageBox.Valori
+        Dim loValoriMessaggioVolume As MessageBox.Valori
         Dim lnNumeroMenu As Integer
         Dim lnPosizione As Byte
         Dim loGraphics As System.Drawing.Graphics
@@ -866,8 +866,8 @@ CaricaMenu:
                     moForm(miIndiceFormCorrente).CancellaVociMenu()
                 End If
 
-                If psIdMenu = "youtube" And (mbtYoutubeState = 1 _
-                    Or mbtYoutubeState = 2 _
+                If psIdMenu = "youtube" And (mbtYoutubeState = PlayerYoutube.StatoPlayerYoutube.Playing _
+                    Or mbtYoutubeState = PlayerYoutube.StatoPlayerYoutube.Paused _
                     Or mbtYoutubeState = 3 _
                     Or mbtYoutubeState = 4) Then
                     moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("ascolto") & ": " & msYoutubeTitle, "ascoltoyoutube", "", Nothing, False)
@@ -876,7 +876,7 @@ CaricaMenu:
                 For lnI = 0 To loDataSetVoci.Tables("Voci").Rows.Count - 1
                     lsVoce = loDataSetVoci.Tables("Voci").Rows(lnI)(0).ToString
                     If lsVoce = "pausacontinua" Then
-                        If mbtYoutubeState = 2 Then
+                        If mbtYoutubeState = PlayerYoutube.StatoPlayerYoutube.Paused Then
                             moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("continua"), loDataSetVoci.Tables("Voci").Rows(lnI)(0).ToString, TGStringhe.Traduzioni("ripresadellascolto"), Nothing, False)
                         Else
                             moForm(miIndiceFormCorrente).AggiungiVoceMenu(TGStringhe.Traduzioni("pausa"), loDataSetVoci.Tables("Voci").Rows(lnI)(0).ToString, TGStringhe.Traduzioni("sosponsionetemporaneadellascolto"), Nothing, False)
@@ -1065,10 +1065,10 @@ CaricaMenu:
                 loMessaggio9.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                 moPictureBoxIngranditore.Controls.Add(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = loMessaggio9.SOLVILIN.TGSintesiVocale.ing
-                loValoriMessaggio3 = loMessaggio9.Chiama(lsMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
+                loValoriMessaggioVelocita = loMessaggio9.Chiama(lsMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
                 mbNoKeyUp = True
                 If Not loMessaggio9.SOLVILIN.TGSintesiVocale.WaitUntilDone(10) Then
-                    If loValoriMessaggio3 = MessageBox.Valori.Yes Then
+                    If loValoriMessaggioVelocita = MessageBox.Valori.Yes Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
@@ -1086,13 +1086,13 @@ CaricaMenu:
                         moForm(miIndiceFormCorrente).ChiamaMenu("sintetizzatoredivoce", True, 0)
                     End If
                 Else
-                    If loValoriMessaggio3 = MessageBox.Valori.Yes Then
+                    If loValoriMessaggioVelocita = MessageBox.Valori.Yes Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).ChiudiMenu()
-                    ElseIf loValoriMessaggio3 = MessageBox.Valori.No Then
+                    ElseIf loValoriMessaggioVelocita = MessageBox.Valori.No Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio9.SOLVILIN.TGSintesiVocale.ing)
@@ -1133,10 +1133,10 @@ CaricaMenu:
                 loMessaggio13.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                 moPictureBoxIngranditore.Controls.Add(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                 ingranditore = loMessaggio13.SOLVILIN.TGSintesiVocale.ing
-                loMessaggio16 = loMessaggio13.Chiama(lsMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
+                loValoriMessaggioVolume = loMessaggio13.Chiama(lsMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
                 mbNoKeyUp = True
                 If Not loMessaggio13.SOLVILIN.TGSintesiVocale.WaitUntilDone(10) Then
-                    If loMessaggio16 = MessageBox.Valori.Yes Then
+                    If loValoriMessaggioVolume = MessageBox.Valori.Yes Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
@@ -1154,13 +1154,13 @@ CaricaMenu:
                         moForm(miIndiceFormCorrente).ChiamaMenu("sintetizzatoredivoce", True, 0)
                     End If
                 Else
-                    If loMessaggio16 = MessageBox.Valori.Yes Then
+                    If loValoriMessaggioVolume = MessageBox.Valori.Yes Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).ChiudiMenu()
-                    ElseIf loMessaggio16 = MessageBox.Valori.No Then
+                    ElseIf loValoriMessaggioVolume = MessageBox.Valori.No Then
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize
                         moPictureBoxIngranditore.Controls.Remove(loMessaggio13.SOLVILIN.TGSintesiVocale.ing)
@@ -1296,9 +1296,9 @@ CaricaMenu:
                     Case "grandezzadellelettereingranditore"
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex = Me.SOLVILIN.TGDimensioneCaratteriIngranditore - 6
                     Case "grandezzaordinari"
-                        mbNotAggionaLeftMenu = True
+                        mbNotAggiornaLeftMenu = True
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex = Me.SOLVILIN.TGDimensioneCaratteriOrdinari - 6
-                        mbNotAggionaLeftMenu = False
+                        mbNotAggiornaLeftMenu = False
                 End Select
                 moForm(miIndiceFormCorrente).mbNonLeggere = False
 
@@ -1487,9 +1487,9 @@ LeggiMenuDimensioni:
                 AddHandler moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).DoubleClick, AddressOf MenuDoubleClick
             Case "basso", "alto"
                 If psIdMenu = "basso" Then
-                    lnPosizione = 2
+                    lnPosizione = DockStyle.Bottom
                 Else
-                    lnPosizione = 1
+                    lnPosizione = DockStyle.Top
                 End If
                 Me.SOLVILIN.TGPosizioneIngranditore = lnPosizione
                 splSeparatore.Dock = lnPosizione
@@ -1851,9 +1851,6 @@ LeggiMenuDimensioni:
             If InStr(psIdMenu, "coloredellelettereordinari|") <> 0 Then
                 lsSql = "COLOREDELLELETTEREORDINARI"
             End If
-            If InStr(psIdMenu, "coloredellelettereordinari|") <> 0 Then
-                lsSql = "COLOREDELLELETTEREORDINARI"
-            End If
             If InStr(psIdMenu, "coloredellosfondoordinari|") <> 0 Then
                 lsSql = "COLOREDELLOSFONDOORDINARI"
             End If
@@ -1905,7 +1902,6 @@ LeggiMenuDimensioni:
 
         If InStr(psIdMenu, "ricercheinyoutuberecenti|#chiave#|") > 0 Then
             laVoci = Split(psIdMenu, "|#chiave#|")
-            laVoci(1) = laVoci(1)
             YoutubeRicercheRecentiAggiorna(laVoci(1))
             YoutubeRicercheRecenti(True)
             CaricaMenuRisultatiRicercaYoutube("ricercarisultatiyoutube", laVoci(1))

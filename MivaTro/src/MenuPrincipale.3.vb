@@ -1,38 +1,6 @@
 Partial Public Class MenuPrincipale
     Inherits SOLVILIN.Form
 
-#Region " Dichiarazioni "
-
-    '************************************************************************************
-    ' Dichiarazione Date di Modifica
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione Ingranditore
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione Form
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione TG Ocx
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione variabili per resize form
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione evento click menu
-    '************************************************************************************
-
-    '************************************************************************************
-    '   Dichiarazione Variabili Update
-    '************************************************************************************
-
-#End Region
-
 #Region " Gestione Menu "
 
 
@@ -63,7 +31,7 @@ Partial Public Class MenuPrincipale
 
         If mbMenuConfigurazioneSchermoEnter Then
 
-            mbAggionaLeftMenu = True
+            mbAggiornaLeftMenu = True
 
             lasLinee = Split(moForm(miIndiceFormCorrente).TGVociMenu(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex).ToString, "|")
 
@@ -94,19 +62,19 @@ Partial Public Class MenuPrincipale
     End Sub
 
     Private Sub MenuSelectedIndexChangedVolume()
-        Dim lbVolume As Byte
+        Dim lbtVolume As Byte
 
-        lbVolume = CType(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex + 1, Byte)
-        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.setVolume(lbVolume * 5)
+        lbtVolume = CType(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex + 1, Byte)
+        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.setVolume(lbtVolume * 5)
     End Sub
 
 
     Private Sub MenuSelectedIndexChangedVelocita()
-        Dim lbVelocita As Byte
+        Dim lbtVelocita As Byte
 
-        lbVelocita = CType(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex + 1, Byte)
+        lbtVelocita = CType(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex + 1, Byte)
 
-        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.setVelocita(lbVelocita - 11)
+        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.setVelocita(lbtVelocita - 11)
     End Sub
 
 
@@ -238,11 +206,11 @@ Partial Public Class MenuPrincipale
     End Sub
 
     Private Sub MenuPrincipale_HandleCreated(sender As Object, e As EventArgs) Handles Me.HandleCreated
-        Dim lrRequst As System.Net.WebRequest
+        Dim lrRequest As System.Net.WebRequest
         Dim lrResponse As System.Net.WebResponse
         Dim i As Integer
 
-        lrRequst = System.Net.WebRequest.Create("http://www.tgaggiornamenti.example/MivaTro/MivaTro.exe")
+        lrRequest = System.Net.WebRequest.Create("http://www.tgaggiornamenti.example/MivaTro/MivaTro.exe")
 
 #Region " Cancella file update "
 
@@ -256,7 +224,7 @@ Partial Public Class MenuPrincipale
         ' PER LE DATE NEL WEBSERVER<->SO
 
         On Error Resume Next
-        lrResponse = lrRequst.GetResponse
+        lrResponse = lrRequest.GetResponse
 
         For i = 0 To lrResponse.Headers.Count - 1
             If lrResponse.Headers.Keys(i) = "Last-Modified" Then
@@ -342,10 +310,10 @@ Partial Public Class MenuPrincipale
         Dim lsIdMenu As String
 
         If My.Computer.Network.IsAvailable Then
-            Dim lnInternet As New SOLVILIN.Internet
+            Dim loInternet As New SOLVILIN.Internet
 
             If Not System.IO.File.Exists(Application.StartupPath + "\Suoni\SelezionaVoce.wav") Then
-                lnInternet.DownloadFile("http://www.tgaggiornamenti.example/MivaTro/Suoni/SelezionaVoce.wav", Application.StartupPath + "\Suoni\SelezionaVoce.wav", moPictureBoxIngranditore, True, False)
+                loInternet.DownloadFile("http://www.tgaggiornamenti.example/MivaTro/Suoni/SelezionaVoce.wav", Application.StartupPath + "\Suoni\SelezionaVoce.wav", moPictureBoxIngranditore, True, False)
             End If
         End If
 

@@ -6,7 +6,6 @@ Partial Public Class MenuPrincipale
     Private Sub MenuKeyUp(sender As Object, e As System.Windows.Forms.KeyEventArgs)
         If mbNoKeyUp = True Then Exit Sub
 
-        Dim bNoKeyUp As Boolean
         Dim stLastMenu As String = moForm(miIndiceFormCorrente).TGVociMenu(moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex).ToString
 
         Select Case e.KeyCode
@@ -29,14 +28,13 @@ Partial Public Class MenuPrincipale
                         If Me.SOLVILIN.TGLingua = "IT" Then
                             stParola = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString)
                         End If
-                        Dim stPath As String = moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString
-                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(stPath, stParola, "", 0, 0, True)
+                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString, stParola, "", 0, 0, True)
                     End If
                     Exit Sub
                 ElseIf InStr(stLastMenu, "youtubelistacancellazione|#link#|") > 0 Then
                     Dim lRis As MessageBox.Valori
                     Dim stSql As String
-                    Dim stListe As DataSet = New DataSet, stLettura As String, iLista As Long
+                    Dim listaDataSet As DataSet = New DataSet
                     Dim stVideo As String = CaricaParametriVideoYoutube(stLastMenu, True)
                     GestioneMultiplaYoutube(False)
                     If UBound(moForm(miIndiceFormCorrente).TGVociMenuSelezionate) >= 0 Then
@@ -71,11 +69,11 @@ Partial Public Class MenuPrincipale
                         If lRis = MessageBox.Valori.Yes Then
                             TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                            stListe = TGDataBase.Query(stSql, "YoutubeListe")
+                            listaDataSet = TGDataBase.Query(stSql, "YoutubeListe")
 
                             For i = 0 To UBound(moForm(miIndiceFormCorrente).TGVociMenuSelezionate)
                                 stVideo = CaricaParametriVideoYoutube(moForm(miIndiceFormCorrente).TGVociMenuSelezionate(i), True)
-                                stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & stListe.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
+                                stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & listaDataSet.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
                                 TGDataBase.Command(stSql)
                             Next
                             TGDataBase.ChiudiConnessione()
@@ -102,7 +100,7 @@ Partial Public Class MenuPrincipale
                         mbNoKeyUp = False
                     Else
                         Dim MessBox As New MessageBox, stMessaggio As String = Replace(Replace(TGStringhe.Traduzioni("confermicancellarevideodallalista"), "###NUM###", TGStringhe.Traduzioni("un")), "###NOMELISTA###", """" & msTitoloExtra & """")
-                        ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" del script della messagebox
                         MessBox.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
                         MessBox.SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = False
@@ -117,20 +115,20 @@ Partial Public Class MenuPrincipale
                         mbNoKeyUp = True
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
-                        ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" del script della messagebox
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
-                        ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" del script della messagebox
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
-                        ' gestione ingranditore "separato" del script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" del script della messagebox
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         If lRis = MessageBox.Valori.Yes Then
                             TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
-                            stListe = TGDataBase.Query(stSql, "YoutubeListe")
-                            stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & stListe.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
+                            listaDataSet = TGDataBase.Query(stSql, "YoutubeListe")
+                            stSql = "Delete From YOUTUBELISTEVIDEO Where IDLISTA=" & listaDataSet.Tables("YoutubeListe").Rows(0).Item(0) & " and IDVIDEO='" & Replace(stVideo, "'", "''") & "'"
                             TGDataBase.Command(stSql)
                             TGDataBase.ChiudiConnessione()
                             ' apro l'ultimo menu
@@ -201,12 +199,11 @@ Partial Public Class MenuPrincipale
 
                     Case "inserimentoinunalista"
                         ' 11/02/2014 
-                        Dim lVoce As Integer
                         Dim nuovaLista As Boolean
-                        If ListeYoutubeSalvate() <> 0 Then GoTo Frammento
+                        If ListeYoutubeSalvate() <> 0 Then GoTo SceltaListaPerVideo
 salvaVideoInUnaLista2:
                         Dim inserimentoInUnaListaWinDialog As New Campi
-                        inserimentoInUnaListaWinDialog.Aggiungi(TGStringhe.Traduzioni("nomelista") & ":", Campi.Tipo.testo, 0, "nomelista", TGStringhe.Traduzioni("nomedituasceltalista"), "", True, Nothing)
+                        inserimentoInUnaListaWinDialog.Aggiungi(TGStringhe.Traduzioni("nomelista") & ":", Campi.Tipo.Testo, 0, "nomelista", TGStringhe.Traduzioni("nomedituasceltalista"), "", True, Nothing)
                         ' gestione ingranditore "separato" nello script della windialog
                         inserimentoInUnaListaWinDialog.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                         moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -237,7 +234,7 @@ salvaVideoInUnaLista2:
                             End If
                         ElseIf IsNothing(stListaOutput(0)) = True And nuovaLista Then
                             nuovaLista = False
-                            GoTo Frammento
+                            GoTo SceltaListaPerVideo
                         End If
 
                         moForm(miIndiceFormCorrente).LeggiMenu()
@@ -249,12 +246,11 @@ salvaVideoInUnaLista2:
                         If Me.SOLVILIN.TGLingua = "IT" Then
                             stParola = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString)
                         End If
-                        Dim stPath As String = moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString
-                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(stPath, stParola, "", 0, 0, True)
+                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString, stParola, "", 0, 0, True)
                         mbNoKeyUp = False
                         Exit Select
 
-Frammento:
+SceltaListaPerVideo:
                         Dim obj As MenuDialog
                         obj = New MenuDialog
                         ' gestione ingranditore "separato" nello script della menudialog
@@ -329,7 +325,7 @@ Frammento:
                                 Select Case lRisultato
                                     Case -1
                                         ' come se avessi premuto ESC, di nuovo (inserimento in una lista)
-                                        GoTo Frammento
+                                        GoTo SceltaListaPerVideo
                                     Case Else
                                         If InserisciVideoInUnaLista(lista(lRisultato)) = True Then
                                             MessaggeBoxMivaTro("aggiuntoallalista", True, "###NOMELISTA###", """" & lista(lRisultato) & """")
@@ -345,12 +341,12 @@ Frammento:
                         mbNoKeyUp = False
 
                     Case "ascoltointeralista"
-                        Dim listeDataset As New DataSet, stGuid As String, lNumeroVideo As Integer, lIdLista As Long
+                        Dim listeDataSet As New DataSet, lNumeroVideo As Integer, lIdLista As Long
                         Dim stSql As String
                         TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                         stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
                         listeDataSet = TGDataBase.Query(stSql, "YoutubeListe")
-                        lIdLista = listeDataSet.Tables("YoutubeListe").Rows(lNumeroVideo).Item(0)
+                        lIdLista = listeDataSet.Tables("YoutubeListe").Rows(0).Item(0)
                         stSql = "Select IDVIDEO, DURATA From YOUTUBELISTEVIDEO Where IDLISTA=" & lIdLista & " Order By NRORDINE"
                         listeDataSet = TGDataBase.Query(stSql, "YoutubeListeVideo")
                         If listeDataSet.Tables("YoutubeListeVideo").Rows.Count > 0 Then
@@ -376,9 +372,9 @@ Frammento:
 
                     Case "rinominarelista"
                         Dim obj As Campi
-RifaiRinominaOutlook:
+RifaiRinominaLista:
                         obj = New Campi
-                        obj.Aggiungi(TGStringhe.Traduzioni("nuovonomedellalista") & ":", Campi.Tipo.testo, 0, "nuovonomedellalista", Replace(TGStringhe.Traduzioni("nomedaassegnareallalista"), "###NOMELISTA###", """" & msTitoloExtra & """"), "", True, Nothing)
+                        obj.Aggiungi(TGStringhe.Traduzioni("nuovonomedellalista") & ":", Campi.Tipo.Testo, 0, "nuovonomedellalista", Replace(TGStringhe.Traduzioni("nomedaassegnareallalista"), "###NOMELISTA###", """" & msTitoloExtra & """"), "", True, Nothing)
                         ' gestione ingranditore "separato" nello script della windialog
                         obj.SOLVILIN.TGSintesiVocale.ing.Height = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Height
                         moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
@@ -429,7 +425,7 @@ RifaiRinominaOutlook:
                                 msTitoloExtra = stRinomina(0)
                                 ResizeOggetti()
                             Else
-                                GoTo RifaiRinominaOutlook
+                                GoTo RifaiRinominaLista
                             End If
                         End If
                         moForm(miIndiceFormCorrente).LeggiMenu()
@@ -441,14 +437,13 @@ RifaiRinominaOutlook:
                         If Me.SOLVILIN.TGLingua = "IT" Then
                             stParola = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString)
                         End If
-                        Dim stPath As String = moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString
-                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(stPath, stParola, "", 0, 0, True)
+                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(lRiga).ToString, stParola, "", 0, 0, True)
                         mbNoKeyUp = False
 
                     Case "eliminazionelista"
                         Dim stSql As String
                         Dim MessBox As New MessageBox, lRis As Integer, stMessaggio As String = Replace(Replace(TGStringhe.Traduzioni("confermieliminarelalista"), "###NUM###", TGStringhe.Traduzioni("un")), "###NOMELISTA###", """" & msTitoloExtra & """")
-                        ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" nello script della messagebox
                         MessBox.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
                         MessBox.SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = False
@@ -463,13 +458,13 @@ RifaiRinominaOutlook:
                         mbNoKeyUp = True
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
-                        ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" nello script della messagebox
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
-                        ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" nello script della messagebox
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus ' per non far leggere nuovamente il menu quando l'ingranditore riceve il focus
                         AddHandler ingranditore.Resize, AddressOf IngranditoreResize ' per ridimensionare le altezze dei menu
-                        ' gestione ingranditore "separato" nello script della messagebox RicercaphonelinkURL
+                        ' gestione ingranditore "separato" nello script della messagebox
                         moPictureBoxIngranditore.Controls.Remove(MessBox.SOLVILIN.TGSintesiVocale.ing)
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
 
@@ -505,11 +500,11 @@ RifaiRinominaOutlook:
 
                     Case "ordinamentolista"
                         Dim obj As MenuDialog
-                        Dim listeDataSet As New DataSet, stGuid As String, lNumeroVideo As Integer, lIdLista As Long, iArray As Integer
+                        Dim listeDataSet As New DataSet, lNumeroVideo As Integer
                         Dim stListeOrdiname() As String
                         Dim stListe() As String
                         Dim stSql As String, stSplitScambio As String
-                        Dim mbRiordinaListe As Boolean, mbSalvaModifiche As Boolean
+                        Dim lbRiordinaListe As Boolean, lbSalvaModifiche As Boolean
 RifaiOrdinamento:
                         obj = New MenuDialog
                         ' gestione ingranditore "separato" nello script della menudialog
@@ -525,7 +520,7 @@ RifaiOrdinamento:
                         moPictureBoxIngranditore.Controls.Add(obj.SOLVILIN.TGSintesiVocale.ing)
                         ingranditore = obj.SOLVILIN.TGSintesiVocale.ing
                         ' 20/04/2014
-                        If mbRiordinaListe = False Then
+                        If lbRiordinaListe = False Then
                             TGDataBase.ApriConnessione(Me.SOLVILIN.PathPrincipale & "\DataBase\Impostazioni.mdb")
                             stSql = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(msTitoloExtra, "'", "''") & "'"
                             listeDataSet = TGDataBase.Query(stSql, "YoutubeListe")
@@ -554,7 +549,7 @@ RifaiOrdinamento:
                         moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Visible = True
                         Select Case lVideo
                             Case -1
-                                If mbSalvaModifiche = True Then
+                                If lbSalvaModifiche = True Then
                                     Dim MessBox As New MessageBox, stMessaggio = TGStringhe.Traduzioni("vuoisalvarequestoordinamento")
                                     ' gestione ingranditore "separato" nello script della messagebox salvaordinamentoplaylist
                                     MessBox.SOLVILIN.TGSintesiVocale.ing.Dock = Me.SOLVILIN.TGPosizioneIngranditore
@@ -566,9 +561,9 @@ RifaiOrdinamento:
                                     MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                     moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                     ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                                    Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
+                                    Dim lRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
 
-                                    If stRisposta = MessageBox.Valori.Yes Then
+                                    If lRisposta = MessageBox.Valori.Yes Then
                                         ' salvo l'ordinamento
                                         Dim listaDataSet As New DataSet
 
@@ -653,10 +648,10 @@ SceltaOrdinamentoLista:
                         moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing.Visible = Not Me.SOLVILIN.TGIngranditoreDisattivato
                         ResizeOggetti()
 
-                        mbRiordinaListe = True
+                        lbRiordinaListe = True
                         Select Case If(lSposta = -1, -1, lVideo)
                             Case -1 ' escape: the video stays where it was, and the order made so far stays
-                                mbRiordinaListe = mbSalvaModifiche
+                                lbRiordinaListe = lbSalvaModifiche
                             Case 0
                                 Select Case lSposta
                                     Case 0
@@ -674,7 +669,7 @@ SceltaOrdinamentoLista:
                                         Array.Copy(stListeOrdiname, lVideo + 1, stListeOrdiname, lVideo, UBound(stListe) - lVideo)
                                         stListeOrdiname(UBound(stListe)) = stSplitScambio
                                 End Select
-                                mbSalvaModifiche = True
+                                lbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
                             Case UBound(stListe)
                                 Select Case lSposta
@@ -693,7 +688,7 @@ SceltaOrdinamentoLista:
                                         Array.Copy(stListeOrdiname, 0, stListeOrdiname, 1, lVideo)
                                         stListeOrdiname(0) = stSplitScambio
                                 End Select
-                                mbSalvaModifiche = True
+                                lbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
                             Case Else
                                 Select Case lSposta
@@ -726,17 +721,16 @@ SceltaOrdinamentoLista:
                                         Array.Copy(stListeOrdiname, lVideo + 1, stListeOrdiname, lVideo, UBound(stListe) - lVideo)
                                         stListeOrdiname(UBound(stListe)) = stSplitScambio
                                 End Select
-                                mbSalvaModifiche = True
+                                lbSalvaModifiche = True
                                 GoTo RifaiOrdinamento
                         End Select
                         GoTo RifaiOrdinamento
 
                     Case Else
-                        Dim stParola As String = "menualmomentonondisponibile"
-                        MessaggeBoxMivaTro(stParola, False, "", "")
+                        MessaggeBoxMivaTro("menualmomentonondisponibile", False, "", "")
                 End Select
             Case Keys.Escape, Keys.Left
-                Dim nFormCorrenteReverseDuplica As Integer, mbAvviaReverseDuplica As Boolean, mbNoResizeDettaglio As Boolean
+                Dim nFormCorrenteReverseDuplica As Integer, lbAvviaReverseDuplica As Boolean, lbNoResizeDettaglio As Boolean
                 moForm(miIndiceFormCorrente).mbMostraCursore = False
 
                 If e.Shift And e.KeyCode = Keys.Left Then
@@ -749,9 +743,9 @@ SceltaOrdinamentoLista:
                         Loop
                     Else
                         Do Until nFormCorrenteReverseDuplica = miIndiceFormCorrente
-                            If mbAvviaReverseDuplica = False Then
+                            If lbAvviaReverseDuplica = False Then
                                 nFormCorrenteReverseDuplica = miIndiceFormCorrente
-                                mbAvviaReverseDuplica = True
+                                lbAvviaReverseDuplica = True
                             End If
                             If nFormCorrenteReverseDuplica = 0 Then
                                 nFormCorrenteReverseDuplica = UBound(moForm)
@@ -774,7 +768,7 @@ SceltaOrdinamentoLista:
 
                     If moForm(miIndiceFormCorrente).ChiudiMenu() = True Then
                         ' 13/04/2014
-                        mbNoResizeDettaglio = True
+                        lbNoResizeDettaglio = True
 
                         If miIndiceFormCorrente = 0 Then
                             If mdtDataLocalExe < mdtDataRemoteExe Then
@@ -790,16 +784,16 @@ SceltaOrdinamentoLista:
                                 MessBox.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                 moPictureBoxIngranditore.Controls.Add(MessBox.SOLVILIN.TGSintesiVocale.ing)
                                 ingranditore = MessBox.SOLVILIN.TGSintesiVocale.ing
-                                Dim stRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
+                                Dim lRisposta As MessageBox.Valori = MessBox.Chiama(stMessaggio, MessageBox.Bottoni.YesNoCancel, False, TGStringhe.Traduzioni("domanda"))
 
-                                Select Case stRisposta
+                                Select Case lRisposta
                                     Case MessageBox.Valori.Yes ' vuole aggiornare MivaTro
-                                        Dim ObjNet As Internet, stV As String, stRV As String, stValori() As String
+                                        Dim ObjNet As Internet, stPagina As String, stElencoFile As String, stValori() As String
                                         ObjNet = New Internet
 
-                                        stV = ObjNet.CodicePaginaHTML("http://www.aggiornamenti.example/TGFileUpdate.asp")
-                                        stRV = RitornaValore("", stV)
-                                        stValori = Split(stRV, "|")
+                                        stPagina = ObjNet.CodicePaginaHTML("http://www.aggiornamenti.example/TGFileUpdate.asp")
+                                        stElencoFile = RitornaValore("", stPagina)
+                                        stValori = Split(stElencoFile, "|")
                                         Dim i As Byte
                                         For i = 0 To UBound(stValori)
                                             If stValori(i) = "MivaTro.exe" Then
@@ -826,7 +820,7 @@ SceltaOrdinamentoLista:
                                         MessBox2.SOLVILIN.TGSintesiVocale.ing.ColoreSfondo(Me.SOLVILIN.ConvertiColore(Me.SOLVILIN.TGColoreDelloSfondoIngranditore))
                                         moPictureBoxIngranditore.Controls.Add(MessBox2.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = MessBox2.SOLVILIN.TGSintesiVocale.ing
-                                        Dim stRisp As MessageBox.Valori = MessBox2.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
+                                        Dim lRisp As MessageBox.Valori = MessBox2.Chiama(stMessaggio, MessageBox.Bottoni.YesNo, False, TGStringhe.Traduzioni("domanda"))
 
                                         MessBox2 = New MessageBox
                                         ' gestione ingranditore "separato" nello script della messagebox Update
@@ -840,7 +834,7 @@ SceltaOrdinamentoLista:
                                         moPictureBoxIngranditore.Controls.Add(MessBox2.SOLVILIN.TGSintesiVocale.ing)
                                         ingranditore = MessBox2.SOLVILIN.TGSintesiVocale.ing
 
-                                        If stRisp = MessageBox.Valori.Yes Then
+                                        If lRisp = MessageBox.Valori.Yes Then
                                             mbRiavviaPerUpdate = True
                                             stMessaggio = TGStringhe.Traduzioni("ilprogrammastaperessereriavviato")
                                         Else
@@ -899,7 +893,7 @@ SceltaOrdinamentoLista:
                     End If
                     ' FINE 13/04/2014
                     ' 19/03/2014
-                    If mbNoResizeDettaglio = False Then
+                    If lbNoResizeDettaglio = False Then
                         Dim lMenu As Integer
                         If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "caratteriordinari" Then mbHeightAutofit = True
                         ' ResizeOggetti esegue tutti i rinfreschi necessari sui form
@@ -937,9 +931,8 @@ SceltaOrdinamentoLista:
                 ingranditore.Height = Me.SOLVILIN.TGHeightIngranditore
 
                 mbDuplica = False
-            Case Else
         End Select
-        If bNoKeyUp = False Then ingranditore.Text = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedItem
+        ingranditore.Text = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedItem
     End Sub
 
 End Class

@@ -28,8 +28,8 @@ Partial Public Class MenuPrincipale
     Dim miVociMenuVisibili As Integer = -1
     Dim miMemVociMenuVisibili As Integer = -1
     Dim mbSetSelected As Boolean
-    Dim mbAggionaLeftMenu As Boolean
-    Dim mbNotAggionaLeftMenu As Boolean
+    Dim mbAggiornaLeftMenu As Boolean
+    Dim mbNotAggiornaLeftMenu As Boolean
     Dim mbNoSelectChangeGrandezzaOrdinari As Boolean
     Dim mbRiavviaPerUpdate As Boolean
     'FINE AGGIUNTA MIVATRO
