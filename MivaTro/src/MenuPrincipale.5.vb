@@ -118,8 +118,8 @@ Partial Public Class MenuPrincipale
 
                 ' This runs once: columns are placed side by side again after autofit changed
                 ' their widths, with each name label aligned to its list.
-                If mbAggionaLeftMenu Then
-                    mbAggionaLeftMenu = False
+                If mbAggiornaLeftMenu Then
+                    mbAggiornaLeftMenu = False
                     For i = 1 To UBound(.TGMenu)
                         .TGMenu(i).Left = .TGMenu(i - 1).Left + .TGMenu(i - 1).Width
                         .TGNomeMenu(i).Left = .TGMenu(i).Left
@@ -234,14 +234,14 @@ Partial Public Class MenuPrincipale
     End Function
 
     Public Sub CaricaMenuRisultatiRicercaYoutube(ByVal psIdMenu As String, ByVal psParolaChiave As String)
-        Dim lsSQL As String
-        Dim lsTitolo As String, lsArtista As String
+        Dim lsCodicePagina As String
+        Dim lsTitolo As String, lsMinuti As String
         Dim lsSecondi As String
 
         Dim lnEndPosition As Integer
         Dim lnCurrentPosition As Integer
 
-        Dim lsArtista2 As String
+        Dim lsOre As String
 
         Dim lsLinkvideo As String
         Dim lsTempoVideo As String
@@ -252,9 +252,9 @@ Partial Public Class MenuPrincipale
 
         lsPaginaHttp = "https://www.youtube.com/results?search_query=" & WebUtility.UrlEncode(psParolaChiave) & "&page=" & 1
 
-        lsSQL = loInternet.CodicePaginaHTML(lsPaginaHttp)
+        lsCodicePagina = loInternet.CodicePaginaHTML(lsPaginaHttp)
         ' On this value from CodicePaginaHTML only a message is shown, and no menu is created.
-        If lsSQL = "NoLineaInternet" Then
+        If lsCodicePagina = "NoLineaInternet" Then
             MessaggeBoxMivaTro("questocomputernonestatoconfiguratoperinternet", False, "", "")
         Else
             Dim lsTitoloMenu As String = Replace(TGStringhe.Traduzioni("youtuberisultati"), "###PAROLACHIAVE###", psParolaChiave)
@@ -265,36 +265,36 @@ Partial Public Class MenuPrincipale
             Do While lnCurrentPosition > 0
 
                 ' Get the title name
-                lnCurrentPosition = InStr(lnCurrentPosition, lsSQL, "<h3 class=""yt-lockup-title """ & ">" & "<a href=""")
+                lnCurrentPosition = InStr(lnCurrentPosition, lsCodicePagina, "<h3 class=""yt-lockup-title """ & ">" & "<a href=""")
 
                 If lnCurrentPosition > 0 Then
 
-                    lnEndPosition = InStr(lnCurrentPosition, lsSQL, """" & " class=""")
+                    lnEndPosition = InStr(lnCurrentPosition, lsCodicePagina, """" & " class=""")
                     If lnEndPosition = 0 Then
                         Exit Do
                     End If
-                    lsLinkvideo = Mid(lsSQL, lnCurrentPosition + Len("<h3 class=""yt-lockup-title "">" & "<a href="""), lnEndPosition - lnCurrentPosition - Len("<h3 class=""yt-lockup-title "">" & "<a href="""))
+                    lsLinkvideo = Mid(lsCodicePagina, lnCurrentPosition + Len("<h3 class=""yt-lockup-title "">" & "<a href="""), lnEndPosition - lnCurrentPosition - Len("<h3 class=""yt-lockup-title "">" & "<a href="""))
                     lsLinkvideo = WebUtility.HtmlDecode(lsLinkvideo)
                     ' Links that contain "list" or "user" are skipped, so only single videos are
                     ' added.
                     If InStr(lsLinkvideo, "list") = 0 And InStr(lsLinkvideo, "user") = 0 Then
-                        lnCurrentPosition = InStr(lnEndPosition, lsSQL, "dir=""ltr""" & ">")
+                        lnCurrentPosition = InStr(lnEndPosition, lsCodicePagina, "dir=""ltr""" & ">")
                         If lnCurrentPosition > 0 Then
-                            lnEndPosition = InStr(lnCurrentPosition, lsSQL, "<" & "/a>" & "<" & "span")
+                            lnEndPosition = InStr(lnCurrentPosition, lsCodicePagina, "<" & "/a>" & "<" & "span")
                             If lnEndPosition = 0 Then
                                 Exit Do
                             End If
-                            lsTitolo = Mid(lsSQL, lnCurrentPosition + Len("dir=""ltr"">"), lnEndPosition - lnCurrentPosition - Len("dir=""ltr"">"))
+                            lsTitolo = Mid(lsCodicePagina, lnCurrentPosition + Len("dir=""ltr"">"), lnEndPosition - lnCurrentPosition - Len("dir=""ltr"">"))
                             lsTitolo = WebUtility.HtmlDecode(lsTitolo)
-                            lnCurrentPosition = InStr(lnEndPosition, lsSQL, """" & ">" & " - ")
+                            lnCurrentPosition = InStr(lnEndPosition, lsCodicePagina, """" & ">" & " - ")
                             If lnCurrentPosition > 0 Then
-                                lnEndPosition = InStr(lnCurrentPosition, lsSQL, "." & "<" & "/span" & ">")
+                                lnEndPosition = InStr(lnCurrentPosition, lsCodicePagina, "." & "<" & "/span" & ">")
                                 If lnEndPosition = 0 Then
                                     Exit Do
                                 End If
-                                lsTempoVideo = Mid(lsSQL, lnCurrentPosition + Len("""" & ">" & " - "), lnEndPosition - lnCurrentPosition - Len("""" & ">" & " - "))
+                                lsTempoVideo = Mid(lsCodicePagina, lnCurrentPosition + Len("""" & ">" & " - "), lnEndPosition - lnCurrentPosition - Len("""" & ">" & " - "))
                                 lsTempoVideo = WebUtility.HtmlDecode(lsTempoVideo)
-                                lnCurrentPosition = InStr(lnEndPosition, lsSQL, "ellipsis-2"" dir=""ltr""" & ">")
+                                lnCurrentPosition = InStr(lnEndPosition, lsCodicePagina, "ellipsis-2"" dir=""ltr""" & ">")
                                 ' Keeps the text after the first ": " and trims the leading space;
                                 ' if there is no ": ", the whole string is kept.
                                 lsTempoVideo = Trim(Mid(lsTempoVideo, InStr(lsTempoVideo, ": ") + 1, Len(lsTempoVideo)))
@@ -313,14 +313,14 @@ Partial Public Class MenuPrincipale
                                     Case 6
                                         lsTempoVideo = "0" & lsTempoVideo
                                 End Select
-                                lsArtista2 = Hour(lsTempoVideo)
-                                lsArtista = Minute(lsTempoVideo)
+                                lsOre = Hour(lsTempoVideo)
+                                lsMinuti = Minute(lsTempoVideo)
                                 lsSecondi = Second(lsTempoVideo)
 
                                 Dim lsTempoVideoInSeconds As String
                                 ' Total length in seconds, for example "00:03:25" gives 0*3600 +
                                 ' 3*60 + 25 = 205.
-                                lsTempoVideoInSeconds = lsArtista2 * 3600 + lsArtista * 60 + lsSecondi
+                                lsTempoVideoInSeconds = lsOre * 3600 + lsMinuti * 60 + lsSecondi
                                 lsTempoVideo = TGStringhe.ConvertiTempoInStringa(lsTempoVideo)
 
                                 ' The item value has the form
@@ -353,7 +353,7 @@ Partial Public Class MenuPrincipale
             moPictureBoxIngranditore.Controls.Remove(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
             moPictureBoxIngranditore.Controls.Add(moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing)
             ingranditore = moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.ing
-            AddHandler ingranditore.GotFocus, AddressOf ingranditoreGotFocus
+            AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
             AddHandler ingranditore.Resize, AddressOf IngranditoreResize
             moForm(miIndiceFormCorrente).ChiamaMenu(psIdMenu, False, 0)
             mbDuplica = True

@@ -12,40 +12,40 @@ Partial Public Class MenuPrincipale
         On Error GoTo Exit_Tick
 
         Static lHtmlElement As HtmlElement
-        Dim lsYoutubeState As String
+        Dim lsVoceLetta As String
         ' Statics keep their values between ticks. siContatore counts state-0 ticks and
         ' liContatore counts state-1 ticks, and each is reset only on reaching 10, not when the
         ' state changes.
         Static siContatore As Integer
         Static liContatore As Integer
-        ' Every state-0 tick clears mbLingua. The next state-1 tick then rewrites the menu title
+        ' Every state-0 tick clears sbTitoloAggiornato. The next state-1 tick then rewrites the menu title
         ' once, even when the video title is unchanged.
-        Static mbLingua As Boolean
-        Dim miIndice As Integer
-        Static msTitoloVideoYoutube As String
+        Static sbTitoloAggiornato As Boolean
+        Dim liIndiceVoce As Integer
+        Static ssTitoloVideoYoutube As String
 
         lHtmlElement = moDocumentoHTML.GetElementById("state")
         ' An empty or -1 state leaves every field and the menu untouched for this tick.
-        If Trim(lHtmlElement.GetAttribute("value").ToString) = "" _
-            Or Trim(lHtmlElement.GetAttribute("value").ToString) = "-1" Then
+        If Trim(lHtmlElement.GetAttribute("value")) = "" _
+            Or Trim(lHtmlElement.GetAttribute("value")) = "-1" Then
             Exit Sub
         End If
         ' CByte throws outside 0 to 255, and the error handler turns that into a skipped tick.
-        mbtYoutubeState = CByte(lHtmlElement.GetAttribute("value").ToString)
+        mbtYoutubeState = CByte(lHtmlElement.GetAttribute("value"))
         lHtmlElement = moDocumentoHTML.GetElementById("titlevideo")
         msYoutubeTitle = lHtmlElement.GetAttribute("value").ToString
         lHtmlElement = moDocumentoHTML.GetElementById("duration")
         ' The page writes a fractional duration with a dot, read as the decimal separator whatever
         ' the culture. CInt then rounds half to even, so 212.5 becomes 212.
-        miSecondiVideoYoutube = CInt(Double.Parse(lHtmlElement.GetAttribute("value").ToString, Globalization.CultureInfo.InvariantCulture))
+        miSecondiVideoYoutube = CInt(Double.Parse(lHtmlElement.GetAttribute("value"), Globalization.CultureInfo.InvariantCulture))
 
         Select Case mbtYoutubeState
-            Case 1
+            Case PlayerYoutube.StatoPlayerYoutube.Playing
                 ' The last element of TGMenu is the top menu. The title is rewritten only when its
                 ' tag is ascoltoyoutube and the video title has changed.
                 If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "ascoltoyoutube" Then
-                    If msTitoloVideoYoutube <> msYoutubeTitle Then
-                        mbLingua = True
+                    If ssTitoloVideoYoutube <> msYoutubeTitle Then
+                        sbTitoloAggiornato = True
                         If Me.SOLVILIN.TGLingua = "IT" Then
                             moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Text _
                                 = TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("ascoltobrano")) & ": " & msYoutubeTitle
@@ -55,11 +55,11 @@ Partial Public Class MenuPrincipale
                         End If
                         ResizeOggetti()
                     End If
-                    msTitoloVideoYoutube = msYoutubeTitle
+                    ssTitoloVideoYoutube = msYoutubeTitle
                 End If
-                If Not mbLingua Then
+                If Not sbTitoloAggiornato Then
                     If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "ascoltoyoutube" Then
-                        mbLingua = True
+                        sbTitoloAggiornato = True
                         If Me.SOLVILIN.TGLingua = "IT" Then
                             moForm(miIndiceFormCorrente).TGNomeMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Text _
                                 = TGStringhe.EliminaAccenti(TGStringhe.Traduzioni("ascoltobrano")) & ": " & msYoutubeTitle
@@ -72,16 +72,16 @@ Partial Public Class MenuPrincipale
                 End If
                 ' On the youtube menu, a new title rebuilds the menu and selects the first entry.
                 If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "youtube" Then
-                    If msTitoloVideoYoutube <> msYoutubeTitle Then
-                        mbLingua = True
+                    If ssTitoloVideoYoutube <> msYoutubeTitle Then
+                        sbTitoloAggiornato = True
                         NuovoMenu("youtube", False, True)
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SetSelected(0, True)
                     End If
-                    msTitoloVideoYoutube = msYoutubeTitle
+                    ssTitoloVideoYoutube = msYoutubeTitle
                 End If
-                If Not mbLingua Then
+                If Not sbTitoloAggiornato Then
                     If moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag = "youtube" Then
-                        mbLingua = True
+                        sbTitoloAggiornato = True
                         NuovoMenu("youtube", False, True)
                         moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SetSelected(0, True)
                     End If
@@ -98,11 +98,11 @@ Partial Public Class MenuPrincipale
                     End If
                 End If
                 YoutubePosizionaPlayer()
-            Case 2
+            Case PlayerYoutube.StatoPlayerYoutube.Paused
                 YoutubePosizionaPlayer()
                 mbNoAggiornaRecenti = True
-            Case 0
-                mbLingua = False
+            Case PlayerYoutube.StatoPlayerYoutube.Stopped
+                sbTitoloAggiornato = False
                 siContatore += 1
                 If siContatore = 10 Then
                     ' The timer is stopped before any DoEvents loop below, so this handler cannot
@@ -146,14 +146,14 @@ Partial Public Class MenuPrincipale
                                 Do
                                     Windows.Forms.Application.DoEvents()
                                 Loop Until moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
-                                miIndice = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
+                                liIndiceVoce = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
                                 ' For Italian, ParoleSpeciali supplies the second text passed to
                                 ' Leggi; in other languages that argument stays Nothing.
                                 If Me.SOLVILIN.TGLingua = "IT" Then
-                                    lsYoutubeState = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(miIndice).ToString)
+                                    lsVoceLetta = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndiceVoce).ToString)
                                 End If
-                                moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(miIndice).ToString _
-                                                                                         , lsYoutubeState, "", 0, 0, True)
+                                moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndiceVoce).ToString _
+                                                                                         , lsVoceLetta, "", 0, 0, True)
                             End If
                         End If
                     Else
@@ -184,8 +184,6 @@ Exit_Tick:
     End Sub
 
     Private Sub CaricaVideoYoutubeMultiSelezione()
-        Dim lMenu As Object
-
         ' The index is advanced before use, so -1 loads the first selected entry. Callers must
         ' keep it from passing UBound of TGVociMenuSelezionate.
         miVociMenuYoutubeSelezionate += 1
@@ -194,8 +192,7 @@ Exit_Tick:
         ' state-1 ticks.
         mbNoAggiornaRecenti = False
         YoutubeStartBrano(0, False)
-        lMenu = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag
-        Select Case lMenu
+        Select Case moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).Tag
             Case "videoyoutuberecenti"
                 YoutubeRecentiAggiorna()
                 YoutubeRecenti(True)
@@ -267,21 +264,20 @@ Exit_Tick:
             Loop Until moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
             tmrYoutubeState.Enabled = lbTimer
             Dim liIndice As Integer
-            Dim lsYoutubeState As String
+            Dim lsVoceLetta As String
             liIndice = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
             If Me.SOLVILIN.TGLingua = "IT" Then
-                lsYoutubeState = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString)
+                lsVoceLetta = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString)
             End If
             moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString _
-                        , lsYoutubeState, "", 0, 0, True)
+                        , lsVoceLetta, "", 0, 0, True)
             mbNoKeyUp = False
-        Else
         End If
     End Sub
 
     Private Sub YoutubeControl(psOperazione As String)
         Dim liIndice As Integer
-        Dim lsYoutubeState As String
+        Dim lsVoceLetta As String
         Dim lHtmlElement As HtmlElement
 
         tmrYoutubeState.Enabled = True
@@ -295,7 +291,7 @@ Exit_Tick:
                 ' Forcing state 0 makes a later YoutubePausaContinua treat the player as stopped
                 ' and send Play.
                 tmrYoutubeState.Enabled = False
-                mbtYoutubeState = 0
+                mbtYoutubeState = PlayerYoutube.StatoPlayerYoutube.Stopped
                 YoutubeNascondiPlayer()
                 ' With a single menu level, the whole form is disposed instead of closing only the
                 ' top menu.
@@ -320,10 +316,10 @@ Exit_Tick:
                 Loop Until moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.WaitUntilDone(10)
                 liIndice = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
                 If Me.SOLVILIN.TGLingua = "IT" Then
-                    lsYoutubeState = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString)
+                    lsVoceLetta = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString)
                 End If
                 moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(moForm(miIndiceFormCorrente).TGVociMenuLettura(liIndice).ToString _
-                                                                             , lsYoutubeState, "", 0, 0, True)
+                                                                             , lsVoceLetta, "", 0, 0, True)
                 mbNoKeyUp = False
             Case "VolumePlus", "VolumeMinus"
                 lHtmlElement = moDocumentoHTML.GetElementById("volume")
@@ -350,7 +346,7 @@ Exit_Tick:
         ' mbtYoutubeState is the last state read by the tick handler, and a click does not change
         ' it before the next tick. State 1 sends Pause and relabels the entry as continua; any
         ' other state sends Play and relabels it as pausa.
-        If mbtYoutubeState = 1 Then
+        If mbtYoutubeState = PlayerYoutube.StatoPlayerYoutube.Playing Then
             If Not pbNoControl Then YoutubeControl("Pause")
             moForm(miIndiceFormCorrente).ModificaVoceMenu("pausacontinua", TGStringhe.Traduzioni("continua") _
                                                           , TGStringhe.Traduzioni("ripresadellascolto"), False)

@@ -3,7 +3,7 @@ Partial Public Class MenuPrincipale
     Private miValoreInterno As Integer
     Private moElementoHTML As HtmlElement
     Private Sub YoutubePrelevaMP3()
-        Dim sBrano As String
+        Dim sVoceLetta As String
         Dim sURL As String
         Dim sOutPut As String
         Dim sMessage As String
@@ -11,7 +11,7 @@ Partial Public Class MenuPrincipale
         Dim oDocument As HtmlDocument
         Dim oElements As HtmlElementCollection
         Dim oElement As HtmlElement
-        Dim sTemp As String
+        Dim sPercorsoFile As String
         Dim iIndiceVoce As Integer
         Dim oGestioneFile As SOLVILIN.GestioneFile
         ' Announce the wait and let the speech finish before navigating, because the loop below
@@ -78,8 +78,7 @@ Partial Public Class MenuPrincipale
             oElement = oDocument.GetElementById("youtube-url")
             ' Fills the site's form with the watch URL of the current video and submits it.
             oElement.SetAttribute("value", "http://www.youtube.com/watch?v=" & msIdVideoYoutube)
-            Dim oCelt As HtmlElement = oDocument.GetElementById("submit")
-            oCelt.InvokeMember("click")
+            oDocument.GetElementById("submit").InvokeMember("click")
             ' Waits twice because the submit can leave the document loading again after the first
             ' Complete.
             While oBrowser.ReadyState <> WebBrowserReadyState.Complete
@@ -124,12 +123,12 @@ Partial Public Class MenuPrincipale
 
                         iIndiceVoce = moForm(miIndiceFormCorrente).TGMenu(UBound(moForm(miIndiceFormCorrente).TGMenu)).SelectedIndex
                         If SOLVILIN.TGLingua = "IT" Then
-                            ' sBrano here, and sURL in the timeout branch, carry only the spoken
-                            ' form of the menu item.
-                            sBrano = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(iIndiceVoce).ToString)
+                            ' sVoceLetta holds the spoken form of the menu item. The timeout
+                            ' branch below reuses sURL for the same purpose.
+                            sVoceLetta = TGStringhe.ParoleSpeciali(moForm(miIndiceFormCorrente).TGVociMenuLettura(iIndiceVoce).ToString)
                         End If
                         sMessage = moForm(miIndiceFormCorrente).TGVociMenuLettura(iIndiceVoce).ToString
-                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(sMessage, sBrano, "", 0, 0, True)
+                        moForm(miIndiceFormCorrente).SOLVILIN.TGSintesiVocale.Leggi(sMessage, sVoceLetta, "", 0, 0, True)
                         mbNoKeyUp = False
                         oInternet.EndTimer()
                         Exit Sub
@@ -214,7 +213,7 @@ Partial Public Class MenuPrincipale
                 ingranditore = oGestioneFile.SOLVILIN.TGSintesiVocale.ing
                 ' The suggested file name is the video title, with the characters removed by
                 ' EliminaCaratteriFile, plus ".mp3". An empty result means no path was chosen.
-                sTemp = oGestioneFile.Chiama(moPictureBoxIngranditore, TGStringhe.EliminaCaratteriFile(msYoutubeTitle) & ".mp3")
+                sPercorsoFile = oGestioneFile.Chiama(moPictureBoxIngranditore, TGStringhe.EliminaCaratteriFile(msYoutubeTitle) & ".mp3")
                 mbNoKeyUp = True
                 AddHandler ingranditore.GotFocus, AddressOf IngranditoreGotFocus
                 AddHandler ingranditore.Resize, AddressOf IngranditoreResize
@@ -238,8 +237,8 @@ Partial Public Class MenuPrincipale
 
                 ' The download starts only after the menu has been announced again, and only if a
                 ' path was chosen.
-                If sTemp <> "" Then
-                    oInternet.DownloadFile(sURL, sTemp, moPictureBoxIngranditore, False, True)
+                If sPercorsoFile <> "" Then
+                    oInternet.DownloadFile(sURL, sPercorsoFile, moPictureBoxIngranditore, False, True)
                 End If
                 mbNoKeyUp = False
             End If

@@ -5,9 +5,9 @@ Partial Public Class MenuPrincipale
 
 
     'Dice in forma parlata quale sia la sintesi vocale utilizzata
-    Private Function SintesiVocaleASchermo(ByVal spIdSintesiVocale As String) As String
+    Private Function SintesiVocaleASchermo(ByVal psIdSintesiVocale As String) As String
 
-        Select Case spIdSintesiVocale
+        Select Case psIdSintesiVocale
             Case "Vocalizer Expressive Federica Premium High 22kHz"
                 Return "Expressive Federica"
 
@@ -25,7 +25,7 @@ Partial Public Class MenuPrincipale
 
             ' Unknown synthesizer IDs are spoken exactly as given.
             Case Else
-                Return spIdSintesiVocale
+                Return psIdSintesiVocale
 
         End Select
 
@@ -33,22 +33,22 @@ Partial Public Class MenuPrincipale
 
 
     Private Function CaricaParametriVideoYoutube(ByVal psIdMenu As String, Optional ByVal pbRitornaValore As Boolean = False) As String
-        Dim sTemp2() As String
-        Dim sTemp3() As String
+        Dim sIdESecondi() As String
+        Dim sPartiLink() As String
 
         ' psIdMenu is expected as "...|#link#|/watch?v=ID|#secondi#|N". For example,
         ' "x|#link#|/watch?v=abc|#secondi#|90" gives ID "abc" and 90 seconds.
-        sTemp3 = Split(psIdMenu, "|#link#|")
-        sTemp3(1) = Replace(sTemp3(1), "/watch?v=", "")
-        sTemp2 = Split(sTemp3(1), "|#secondi#|")
+        sPartiLink = Split(psIdMenu, "|#link#|")
+        sPartiLink(1) = Replace(sPartiLink(1), "/watch?v=", "")
+        sIdESecondi = Split(sPartiLink(1), "|#secondi#|")
 
         ' Without the return flag, the ID and duration are stored for InserisciVideoInUnaLista and
         ' Nothing is returned.
         If pbRitornaValore = False Then
-            msIdVideoYoutube = sTemp2(0)
-            miSecondiVideoYoutube = CLng(sTemp2(1))
+            msIdVideoYoutube = sIdESecondi(0)
+            miSecondiVideoYoutube = CLng(sIdESecondi(1))
         Else
-            Return sTemp2(0)
+            Return sIdESecondi(0)
         End If
 
         Return Nothing
@@ -138,7 +138,7 @@ Partial Public Class MenuPrincipale
             TGDataBase.Command(sSQL)
         End If
 
-        'prendo l'Id della Listache c'è o che ho creato.
+        'prendo l'Id della Lista che c'è o che ho creato.
         sSQL = "Select INDICE From YOUTUBELISTE Where NOMELISTA='" & Replace(psNomeLista, "'", "''") & "'"
         oDataSet = TGDataBase.Query(sSQL, "YoutubeListe")
         lIdLista = CLng(oDataSet.Tables("YoutubeListe").Rows(0).Item(0))
