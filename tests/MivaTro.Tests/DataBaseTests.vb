@@ -37,7 +37,7 @@ Public Class DataBaseTests
         Dim loDb = Apri("Impostazioni")
         Dim lsEsiste = "Select COUNT(*) From MSYSOBJECTS Where TYPE=1 And NAME='YoutubeListe'"
         Assert.Equal(0, CInt(loDb.Query(lsEsiste, "MSysObjects").Tables(0).Rows(0)(0)))
-        ' The tables as MenuPrincipale.3.vb creates them.
+        ' The tables as MenuPrincipale.AnteprimeEAvvio.vb creates them.
         Assert.True(loDb.Command("Create Table YoutubeListe(Indice autoincrement primary Key,NomeLista Memo Not Null)"))
         Assert.True(loDb.Command("Create Table YoutubeListeVideo(Indice autoincrement primary Key,IDLista Long Not Null,IdVideo Text(15) Not Null,Titolo Text(255) Not Null,Durata Short Not Null,NrOrdine Long Not Null,CONSTRAINT fk_liste FOREIGN KEY (IDLista) REFERENCES YoutubeListe (Indice) ON DELETE CASCADE)"))
         Assert.Equal(1, CInt(loDb.Query(lsEsiste, "MSysObjects").Tables(0).Rows(0)(0)))

@@ -1,6 +1,6 @@
 -- Impostazioni.mdb: the user's settings and lists, written by the program. SINTETIZZATOREDIVOCE and
 -- SCHERMO start empty (New SOLVILIN writes their default row), ABILITAZIONE stays empty, and
--- YOUTUBELISTE / YOUTUBELISTEVIDEO are created by the program itself (MenuPrincipale.3.vb).
+-- YOUTUBELISTE / YOUTUBELISTEVIDEO are created by the program itself (MenuPrincipale.AnteprimeEAvvio.vb).
 CREATE TABLE SINTETIZZATOREDIVOCE (
     SINTESI VARCHAR(255) COLLATE NOCASE,
     VOLUMESINTESI INT,
